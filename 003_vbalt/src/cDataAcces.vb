@@ -41,6 +41,7 @@ Public Class cDataAcces
         QO_UseText = 1 'CommandType.Text
         QO_UseStoredProc = 4 'CommandType.StoredProcedure
         QO_UseDefault = QO_UseText
+        QO_TRAN = QO_UseText
     End Enum
 
     Public Enum StringHandling 'Add additional string types to the list for readability
@@ -291,6 +292,17 @@ L0:
     Public Function ConvertToHTML(ByRef rs As DataRow) As String
 
         Dim sValue As String = ""
+        Dim sDelim As String
+
+        ' Each row ends with "</TD></TR><TR><TD>"; the last row's trailing "<TR><TD>" is cut off.
+        For Each oDR As DataRow In rs.Table.Rows
+            sDelim = ""
+            For Each oCol As DataColumn In rs.Table.Columns
+                sValue = sValue & sDelim & oDR.Item(oCol.ColumnName).ToString
+                sDelim = "</TD><TD>"
+            Next
+            sValue = sValue & "</TD></TR><TR><TD>"
+        Next
 
         sValue = "<TR><TD>" & Left(sValue, Len(sValue) - 8)
 
