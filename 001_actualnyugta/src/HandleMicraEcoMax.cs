@@ -776,14 +776,10 @@ namespace actual_nyugta
                         // latest receipt.
                         if (line.Substring(0, 1) == "#")
                             buff_AR.Clear();
-                        // Consecutive '$2' lines are collected in this inner loop. The line that
-                        // ends the run is not checked for '#' by the outer loop, because the outer
-                        // loop reads the next line first.
-                        while (line != null && line.Substring(0, 1) == "$" && line.Substring(1, 1) == "2")
-                        {
+                        // Each '$2' line is collected; every line is checked for '#' first, so
+                        // a '#' right after a run of '$2' lines starts the next receipt.
+                        if (line.Substring(0, 1) == "$" && line.Substring(1, 1) == "2")
                             buff_AR.Add(line);
-                            line = sr.ReadLine();
-                        }
                     }
                     sr.Close();
                     
