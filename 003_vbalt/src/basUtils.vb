@@ -582,7 +582,9 @@ ErrorHandler:
         ' GetPrivateProfileString returns the number of characters copied. A missing key or an
         ' empty value returns 0, which gives "". Values longer than 254 characters are truncated
         ' to fit the 255-character buffer.
-        If GetPrivateProfileString(strSection, strKey, vbNullString, _
+        ' The default is "" rather than vbNullString: Mono's marshaller cannot pass Nothing as the
+        ' Declare's in/out string, and both mean an empty default.
+        If GetPrivateProfileString(strSection, strKey, "", _
                                    strData, gintMAX_SIZE, strIniFile) Then
             'because the INI functions return fixed length strings, we must
             'cut out the trailing vbNullChar characters

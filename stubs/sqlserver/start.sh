@@ -18,9 +18,9 @@ fi
 mkdir -p "$data"
 nohup dotnet "$dll" --port "$port" --browser-port "${SQLSERVER_BROWSER_PORT:-1434}" --data "$data" "${scripts[@]}" > "$data.log" 2>&1 &
 echo $! > "$data.pid"
-for _ in $(seq 100); do
-  if (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null; then echo "sqlserver-standin: 127.0.0.1:$port, data in $data"; exit 0; fi
+for _ in $(seq 150); do
   kill -0 "$(cat "$data.pid")" 2>/dev/null || break
+  if grep -q "listening" "$data.log"; then cat "$data.log"; exit 0; fi
   sleep 0.2
 done
 cat "$data.log" >&2
