@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
 # Builds, tests and starts the three parts with their stand-ins from stubs/ (see README.md).
 #   ./run.sh build                 build everything (stand-in libraries with gcc, projects with dotnet)
-#   ./run.sh test                  build, start the SQL Server stand-in, run every test under Mono
+#   ./run.sh test [xunit options]  build, start the SQL Server stand-in, run every test under Mono
 #   ./run.sh nyugta                start actual_nyugta with the stand-ins
 #   ./run.sh alt-example           start the alt library's example
 #   ./run.sh vbalt-example CONN Q  print query Q's rows through vb_alt
@@ -28,6 +28,7 @@ with_display() {
 case "${1:-}" in
   build) build ;;
   test)
+    shift
     build
     data=$(mktemp -d /tmp/sqlserver-test.XXXXXX)
     SQLSERVER_DATA="$data/db" "$root/stubs/sqlserver/start.sh"
@@ -40,7 +41,7 @@ case "${1:-}" in
     done
     runner=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472)
     LANG=hu_HU.UTF-8 with_display mono "$runner/xunit.console.exe" "${dlls[@]}" -parallel none -noshadow \
-      -xml "$root/tests/out/results.xml" | tee "$root/tests/out/console.txt"
+      -xml "$root/tests/out/results.xml" "$@" | tee "$root/tests/out/console.txt"
     ;;
   nyugta)
     build
