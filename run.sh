@@ -10,6 +10,8 @@ root=$(cd "$(dirname "$0")" && pwd)
 lib="$root/stubs/lib"
 export LD_LIBRARY_PATH="$lib${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 export MONO_IOMAP=all
+# Mono draws visual-style parts (ComboBoxRenderer in BCDateTimePicker) only with its GTK theme.
+export MONO_VISUAL_STYLES=gtkplus
 export SERVER=${NYUGTA_SERVER:-localhost}
 
 build() {
