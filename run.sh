@@ -41,7 +41,8 @@ case "${1:-}" in
       name=$(basename "$p"); dll=$(ls "$p"bin/Debug/net48/"$name".dll 2>/dev/null || true)
       [ -n "$dll" ] && dlls+=("$dll")
     done
-    runner=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472)
+    packages=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')
+    runner="${packages%/}/xunit.runner.console/2.9.3/tools/net472"
     LANG=hu_HU.UTF-8 with_display mono "$runner/xunit.console.exe" "${dlls[@]}" -parallel none -noshadow \
       -xml "$root/tests/out/results.xml" "$@" | tee "$root/tests/out/console.txt"
     ;;
