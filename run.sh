@@ -53,7 +53,7 @@ case "${1:-}" in
     cp "$root/stubs/micra/KOMENT.TXT" "$bin/"
     : > "$bin/micra_actions.txt"
     echo "register actions: echo 'scan 5991234000011' >> $bin/micra_actions.txt (see README.md)"
-    cd "$bin" && LANG=hu_HU.UTF-8 with_display mono actual_nyugta.exe "DEBUG,#$SERVER"
+    cd "$bin" && LANG=hu_HU.UTF-8 with_display mono actual_nyugta.exe "DEBUG${NYUGTA_SWITCHES:+,$NYUGTA_SWITCHES},#$SERVER"
     ;;
   alt-example)
     build
