@@ -43,7 +43,7 @@ case "${1:-}" in
     done
     packages=$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')
     runner="${packages%/}/xunit.runner.console/2.9.3/tools/net472"
-    LANG=hu_HU.UTF-8 with_display mono "$runner/xunit.console.exe" "${dlls[@]}" -parallel none -noshadow \
+    LANG=hu_HU.UTF-8 with_display timeout 900 mono "$runner/xunit.console.exe" "${dlls[@]}" -parallel none -noshadow \
       -xml "$root/tests/out/results.xml" "$@" | tee "$root/tests/out/console.txt"
     ;;
   nyugta)
