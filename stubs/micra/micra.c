@@ -79,6 +79,17 @@ static void format_quantity(char *out, size_t size, long milli, uint32_t decimal
 
 static char *copy_text(const char *s) { return s ? strdup(s) : NULL; }
 
+static void buffer_event(uint32_t type)
+{
+    ArticleData a1, a2;
+    uint32_t zero = 0;
+    char *text = NULL, *line = NULL;
+    memset(&a1, 0, sizeof a1);
+    memset(&a2, 0, sizeof a2);
+    on_event(type, "", 0, "", 1, "", 0, &zero, &zero, &zero, &a1, &a2, &text, &zero, &zero, &line);
+    free(text); free(line);
+}
+
 static void scan(const char *barcode, const char *quantity)
 {
     ArticleData a1, a2;
@@ -104,25 +115,9 @@ static void scan(const char *barcode, const char *quantity)
     free(a1.Name); free(a1.Barcode); free(a1.BarcodeOfLinkedArticle);
     free(a2.Name); free(a2.Barcode); free(a2.BarcodeOfLinkedArticle);
     free(text); free(line);
-    if (found == 1) {
-        uint32_t zero = 0;
-        text = line = NULL;
-        memset(&a1, 0, sizeof a1);
-        on_event(EVENT_ONLINE_BUFFER, "", 0, "", 1, "", 0, &zero, &zero, &zero, &a1, &a2, &text, &zero, &zero, &line);
-        free(text); free(line);
-    }
+    if (found == 1) buffer_event(EVENT_ONLINE_BUFFER);
 }
 
-static void buffer_event(uint32_t type)
-{
-    ArticleData a1, a2;
-    uint32_t zero = 0;
-    char *text = NULL, *line = NULL;
-    memset(&a1, 0, sizeof a1);
-    memset(&a2, 0, sizeof a2);
-    on_event(type, "", 0, "", 1, "", 0, &zero, &zero, &zero, &a1, &a2, &text, &zero, &zero, &line);
-    free(text); free(line);
-}
 
 /* BUFFER.TXT: a '#' line, then a tab-separated '$2' line a payment (closure, receipt, payment
  * type, 0, 1 for a negative amount, amount), cash handed back last as a negative type-1 line. */

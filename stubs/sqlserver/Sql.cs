@@ -104,9 +104,10 @@ public sealed class Session : IDisposable
     {
         vars ??= new Dictionary<string, object>();
         var outs = new List<Outcome>();
-        if (Regex.IsMatch(StripComments(sql).TrimStart(), @"^create\s+proc(edure)?\b", I))
+        string text = StripComments(sql).Trim();
+        if (Regex.IsMatch(text, @"^create\s+proc(edure)?\b", I))
         {
-            CreateProcedure(StripComments(sql).Trim());
+            CreateProcedure(text);
             return outs;
         }
         foreach (var stmt in Split(sql, ';')) RunStatement(stmt.Trim(), vars, outs);
@@ -115,7 +116,6 @@ public sealed class Session : IDisposable
 
     void RunStatement(string s, Dictionary<string, object> vars, List<Outcome> outs)
     {
-        s = StripComments(s).Trim();
         if (s.Length == 0) return;
         Match m;
         if ((m = Regex.Match(s, @"^use\s+\[?([\w\-]+)\]?$", I)).Success)

@@ -228,9 +228,7 @@ int RemoveMenu(int menu, int position, int flags)
 int DrawMenuBar(int hwnd) { return 1; }
 
 /* No native tree view either: a message to one is taken as done. */
-long SendMessageA(void *hwnd, int msg, void *wparam, void *lparam) { return 1; }
 long SendMessage(void *hwnd, int msg, void *wparam, void *lparam) { return 1; }
-long SendMessageW(void *hwnd, int msg, void *wparam, void *lparam) { return 1; }
 
 /* Windows' registry is not here: every key is not found. */
 #define ERROR_FILE_NOT_FOUND 2
