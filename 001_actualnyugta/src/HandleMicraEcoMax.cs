@@ -562,7 +562,7 @@ namespace actual_nyugta
             {
                 try
                 {
-                    StreamReader sr = new StreamReader(file_path);
+                    using StreamReader sr = new StreamReader(file_path);
                     while ((line = sr.ReadLine()) != null)
                     {
                         ST = line.Split('\t');
@@ -663,10 +663,18 @@ namespace actual_nyugta
             return U;
         }
         
+        /// <summary>
+        /// Set while no background save is running. A save holds the *_m snapshot, Fizmod_a,
+        /// BUFFER.BAK and the shared connection until it sets this again, so the next close and
+        /// the next barcode lookup wait for it.
+        /// </summary>
+        public static System.Threading.ManualResetEvent signalX = new System.Threading.ManualResetEvent(true);
+
         public static void Sql_param_tolt()
         {
             Thread_micra my_p = new Thread_micra();
-            System.Threading.ManualResetEvent signalX = new System.Threading.ManualResetEvent(false);
+            signalX.WaitOne();
+            signalX.Reset();
 
             HandleMicraEcoMax.Copy_cikk();
             my_p.eventX = signalX;
@@ -674,12 +682,13 @@ namespace actual_nyugta
             // Queue the task and data
             try
             {
-                // The worker signals signalX when it finishes. signalX is a local, so nothing here
-                // waits on it, and this call returns before the save is done.
+                // The worker signals signalX when it finishes; this call returns before the save
+                // is done.
                 System.Threading.ThreadPool.QueueUserWorkItem(new System.Threading.WaitCallback(my_p.Sql_rogzit));
             }
             catch (NotSupportedException)
             {
+                signalX.Set();
                 if (DLLDebugMode == 1)
                 {
                     string T = "Nem támogatott op. rendszer. Nem Windows 2000";
@@ -691,8 +700,8 @@ namespace actual_nyugta
         public static void Copy_cikk()
         {
             // The *_m dictionaries are a snapshot for the worker thread. They are refilled here on
-            // the calling thread before the work item is queued, so the live dictionaries can be
-            // cleared straight afterwards.
+            // the calling thread, once the previous save has finished with them, before the work
+            // item is queued, so the live dictionaries can be cleared straight afterwards.
             oba_m.Clear();
             Cikk_n_b_m.Clear();
 
@@ -737,8 +746,8 @@ namespace actual_nyugta
         }
 
         /// <summary>
-        /// Returns false on a missing file, a read error or an unparsable field. Fizmod_a is
-        /// cleared first, so it holds no stale payments on failure.
+        /// Returns false on a missing file, a read error, no payment line or an unparsable field.
+        /// Fizmod_a is cleared first, so it holds no stale payments on failure.
         /// </summary>
         private bool Nyugta_sorszam(ref int nyugta_sorszam1, ref int nyugta_sorszam2)
         {
@@ -768,7 +777,7 @@ namespace actual_nyugta
                     File.Copy(file_path, HandleMicraEcoMax.nyugta_sorszam_txt_path + "\\BUFFER.BAK",true);
 
                     file_path = HandleMicraEcoMax.nyugta_sorszam_txt_path + "\\BUFFER.BAK";
-                    StreamReader sr = new StreamReader(file_path);
+                    using StreamReader sr = new StreamReader(file_path);
                     while ((line = sr.ReadLine()) != null)
                     {
                         // A line starting with '#' drops every payment line collected so far, so
@@ -858,9 +867,9 @@ namespace actual_nyugta
                     }
                     else
                     {
-                        // With no '$2' lines the method returns true, so Sql_rogzit still saves
-                        // with both receipt numbers left at 1.
-                        B = true;
+                        // With no '$2' lines there is no payment and no receipt number, so the
+                        // receipt is not saved.
+                        B = false;
                         Hiba_ir("0");
                         return B;
                     }
@@ -914,8 +923,7 @@ namespace actual_nyugta
 
         public void Sql_rogzit(Object stateInfo)
         {
-            // Both numbers start at 1 and keep that value if Nyugta_sorszam returns true without
-            // parsing them.
+            // Both numbers start at 1; Nyugta_sorszam returns true only once it has parsed them.
             int nyugta_sorszam1 = 1;
             int nyugta_sorszam2 = 1;
             //Nyugta sorszam es fiz_mod

@@ -27,7 +27,7 @@ namespace actual_nyugta
                         }
                         if (arg[i].Trim().Substring(0, 1) == "#")
                         {
-                            dt_micra.gstrDataSource = arg[i].Trim().Substring(1, arg[i].Length - 1);
+                            dt_micra.gstrDataSource = arg[i].Trim().Substring(1);
                         }
                     }
                 }

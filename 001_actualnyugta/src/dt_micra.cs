@@ -286,7 +286,7 @@ namespace actual_nyugta
                 bOk = !g_DataAcces.Sql_connect(sConnString);
 
                 sLekerdez = "select [ParameterName],[Value] from AdmParameter where [ParameterGroupID]=353 order by [orderNo]";
-                bOk = g_DataAcces.GetRecordSet_m(sLekerdez, false, cDataAcces.QueryOptions.QO_TRAN, ref dtTemp_, null);
+                bOk = bOk && g_DataAcces.GetRecordSet_m(sLekerdez, false, cDataAcces.QueryOptions.QO_TRAN, ref dtTemp_, null);
                 if (bOk)
                 {
                     //Miracli datatable feldolgozása
@@ -394,6 +394,8 @@ namespace actual_nyugta
             {
                 //Temp adatbázis kapcsolat, ha nem nyitva akkor meg kell nyitni 
                 //Pickistlist connstring van az actualban
+                //A háttérben futó nyugta mentés tranzakciója ugyanezt a kapcsolatot használja, annak végét meg kell várni
+                HandleMicraEcoMax.signalX.WaitOne();
                 if (DbConnection1.State == ConnectionState.Closed)
                 {
                     DbConnection1.ConnectionString = sConnString;//Connstring picklistlist vagy adminnál levő
@@ -685,7 +687,7 @@ namespace actual_nyugta
                     }
                     sCikk_O_tipusa = ob_rek.QuantityOfSale;
                     sCikk_O_tipusa = sCikk_O_tipusa.Replace(".", ",");
-                    cm.Parameters[5].Value = double.Parse(ob_rek.ValueAfterDiscSurch);
+                    cm.Parameters[5].Value = double.Parse(ob_rek.ValueAfterDiscSurch.Replace(".", ","));
                     cm.Parameters[4].Value = double.Parse(sCikk_O_tipusa);
                     cm.Parameters[6].Value = false;                //false Ha nem storno
                     cm.ExecuteNonQuery();

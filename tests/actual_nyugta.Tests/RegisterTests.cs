@@ -122,6 +122,9 @@ public class RegisterTests
             Assert.True(Nyugta.WaitFor(() => Saved() == 4));
             Nyugta.Act("scan 5991234000011\nclose");
             Assert.True(Nyugta.WaitFor(() => Saved() == 5));
+            // Two receipts closed back to back, the second scanned while the first is saved.
+            Nyugta.Act("scan 5991234000028 2\nscan 5991234000011\nclose\nscan 2000000000060\nclose");
+            Assert.True(Nyugta.WaitFor(() => Saved() == 8));
         }
         finally { hm.m_close(); }
         DataTable heads = Nyugta.Query("ActualCeg", "select PenztargepFejID, NyugtaSorszam, FizmodKod, ComputerName, UserID from kerPenztargepFej where PenztargepKod = @p0 order by 1", Nyugta.Ap);
@@ -136,6 +139,30 @@ public class RegisterTests
         // The second receipt in BUFFER.TXT is paid by its own cash line alone.
         Assert.Equal("", Rows(payments, heads.Rows[1][0]));
         Assert.Equal("1 1 1 420 False", Rows(lines, heads.Rows[1][0]));
+        Assert.Equal(new object[] { "00001/00003", "00001/00004" }, new[] { heads.Rows[2][1], heads.Rows[3][1] });
+        Assert.Equal("1 2 2 500 False; 2 1 1 420 False", Rows(lines, heads.Rows[2][0]));
+        Assert.Equal("1 6 1 400 False", Rows(lines, heads.Rows[3][0]));
+    }
+
+    [Fact]
+    public void Save_reads_dotted_line_values_and_needs_a_payment_line()
+    {
+        Nyugta.Reset();
+        Nyugta.Connect(register: false);
+        HandleMicraEcoMax.P_AP_szam = Nyugta.Ap;
+        HandleMicraEcoMax.oba_m[0] = new OnlineBufferItem { NumberOfPosition = 1, TypeOfPosition = 1, QuantityOfSale = "0.500", ValueAfterDiscSurch = "210.50", Barcode = "5991234000011" };
+        HandleMicraEcoMax.Cikk_n_b_m["5991234000011"] = new CikkNevBarcode { CikkId = 1 };
+        string buffer = Path.Combine(Nyugta.Dir, "BUFFER.TXT");
+        var save = new Thread_micra { eventX = new System.Threading.ManualResetEvent(false) };
+        // Without a payment line there is no receipt number: the save is refused before it starts.
+        File.WriteAllText(buffer, "#\t1\t9\t2026.12.16 10:00:00\t211\r\n");
+        save.Sql_rogzit(null);
+        Assert.Contains("BUFFER.TXT 0. oszlop", Nyugta.Log);
+        Assert.DoesNotContain("Adatbázis olvasási hiba", Nyugta.Log);
+        File.AppendAllText(buffer, "$2\t1\t9\t1\t0\t0\t211\r\n");
+        save.Sql_rogzit(null);
+        DataTable saved = Nyugta.Query("ActualCeg", "select NyugtaSorszam, Mennyiseg, Egysegar from kerPenztargepSor s join kerPenztargepFej f on f.PenztargepFejID = s.PenztargepFejID where PenztargepKod = @p0", Nyugta.Ap);
+        Assert.Equal(new object[] { "00001/00009", 0.5, 210.5 }, saved.Rows.Cast<DataRow>().Single().ItemArray);
     }
 
     [Fact]
