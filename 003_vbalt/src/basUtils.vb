@@ -73,7 +73,7 @@ Public Module basUtils
     Private Const SYNCHRONIZE As Int32 = &H100000
 
     Private Const STANDARD_RIGHTS_READ As Int32 = &H20000
-    Private Const KEY_READ As Boolean = True
+    Private Const KEY_READ As Int32 = ((STANDARD_RIGHTS_READ Or KEY_QUERY_VALUE Or KEY_ENUMERATE_SUB_KEYS Or KEY_NOTIFY) And (Not SYNCHRONIZE))
 
     Private Const KEY_WOW64_64KEY As Int32 = &H100
     Private Const KEY_WOW64_32KEY As Int32 = &H200
@@ -168,7 +168,7 @@ Public Module basUtils
     Public Declare Function OSRegEnumKey Lib "advapi32" Alias "RegEnumKeyA" (ByVal hKey As Int32, ByVal iSubKey As Int32, ByVal lpszName As String, ByVal cchName As Int32) As Int32
     Public Declare Function OSRegOpenKey Lib "advapi32" Alias "RegOpenKeyA" (ByVal hKey As Int32, ByVal lpszSubKey As String, ByRef phkResult As Int32) As Int32
 
-    Public Declare Function OSRegQueryValueEx Lib "advapi32" Alias "RegQueryValueExA" (ByVal hKey As Int32, ByVal lpszValueName As String, ByVal dwReserved As Int32, ByRef lpdwType As Int32, ByRef lpbData As StringBuilder, ByRef cbData As Int32) As Int32
+    Public Declare Function OSRegQueryValueEx Lib "advapi32" Alias "RegQueryValueExA" (ByVal hKey As Int32, ByVal lpszValueName As String, ByVal dwReserved As Int32, ByRef lpdwType As Int32, ByVal lpbData As StringBuilder, ByRef cbData As Int32) As Int32
     Public Declare Function OSRegSetValueEx Lib "advapi32" Alias "RegSetValueExA" (ByVal hKey As Int32, ByVal lpValueName As String, ByVal Reserved As Int32, ByVal dwType As Int32, ByVal lpData As String, ByVal cbData As Int32) As Int32
     Public Declare Function OSRegSetValueNumEx Lib "advapi32" Alias "RegSetValueExA" (ByVal hKey As Int32, ByVal lpValueName As String, ByVal Reserved As Int32, ByVal dwType As Int32, ByRef lpData As StringBuilder, ByVal cbData As Int32) As Int32
 
@@ -279,7 +279,8 @@ Public Module basUtils
         Dim dwMinorVersion As Int32
         Dim dwBuildNumber As Int32
         Dim dwPlatformId As Int32
-        Dim szCSDVersion As String   '  Not using 128 length
+        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValTStr, SizeConst:=128)> _
+        Dim szCSDVersion As String
     End Structure
 
     Public Sub RaiseError(ByRef sModule As String, ByRef sFunction As String, Optional ByRef sAlternateDesc As Object = Nothing, Optional ByVal ErrNo As Int32 = 0)
@@ -484,6 +485,8 @@ Public Module basUtils
         ' lpApplicationName 0 makes the executable come from the first token of the command line.
         ' Handles are inherited, and the current directory and environment are this process's.
         Call CreateProcessA(0, CommandLine, 0, 0, 1, NORMAL_PRIORITY_CLASS, 0, 0, uStartupInfo, uProcessInfo)
+        ' Only the process handle is handed back; the thread handle is not needed.
+        Call CloseHandle(uProcessInfo.hThread)
 
         StartProcess = uProcessInfo.hProcess
 
@@ -637,7 +640,7 @@ ErrorHandler:
 
         hKeyString = strGetHKEYString(hKey)
         If IsX64 Then
-            retVal = OSRegOpenKeyEx(hKey, lpszSubKey, 0, KEY_READ, phkResult)
+            retVal = OSRegOpenKeyEx(hKey, lpszSubKey, 0, KEY_READ Or KEY_WOW64_64KEY, phkResult)
 
         Else
 
@@ -731,14 +734,15 @@ ErrorHandler:
 
         strBuffer = New StringBuilder()
         strBuff2 = New StringBuilder()
-        ' The first call reads the value's type and data length. Only a REG_SZ value is read a
-        ' second time into strBuff2. Any nonzero API result leaves the function with its default
-        ' of False.
-        retVal = OSRegQueryValueEx(hKey, strValueName, 0, lpdwType, strBuffer, lpcbData)
+        ' The first call, with no buffer, reads the value's type and data length. Only a REG_SZ
+        ' value is read a second time into strBuff2, sized to that length. Any nonzero API result
+        ' leaves the function with its default of False.
+        retVal = OSRegQueryValueEx(hKey, strValueName, 0, lpdwType, Nothing, lpcbData)
 
         If retVal Then Exit Function
         If lpdwType = REG_SZ Then
             ' string data was present
+            strBuff2 = New StringBuilder(lpcbData)
             retVal = OSRegQueryValueEx(hKey, strValueName, 0, 0, strBuff2, lpcbData)
             If retVal Then Exit Function
 

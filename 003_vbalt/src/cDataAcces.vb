@@ -168,13 +168,14 @@ L0:
         ' Replaces the public dt field; the rows handed out in rd belong to this table.
         dt = New DataTable("Alt")
         ad = New SqlDataAdapter
+        Dim sdaCommand As New SqlCommand
         GetArray_m = True
         Try
-            Dim sdaCommand As New SqlCommand
             If DbConnection1.State = ConnectionState.Closed Then
                 DbConnection1.Open()
             End If
 
+            If Not IsNothing(aParams) Then CollectParams(sdaCommand, aParams)
             ad.SelectCommand = sdaCommand
             ad.SelectCommand.CommandType = eType
             ad.SelectCommand.CommandText = sQuery
@@ -186,11 +187,15 @@ L0:
             For iCount = 0 To dt.Rows.Count - 1
                 dRowView = dt.Rows(iCount)
                 ' Keys run from 0 to row count minus one. rd must be created by the caller,
-                ' and a key already present makes Add throw, which ends the loop.
+                ' and a key already present makes Add throw, which ends the loop and returns False.
                 rd.Add(iCount, dRowView)
             Next
         Catch ex As Exception
-            GetArray_m = True
+            GetArray_m = False
+            ErrorMsg(Err.Number, "Hiba a adatfelolvasás folyamán. > " & ex.Message, "GetArray_m", C_CLASSNAME, "")
+        Finally
+            ad.Dispose()
+            sdaCommand.Dispose()
         End Try
     End Function
 

@@ -45,7 +45,7 @@ Public Class DataAccessTests
     End Sub
 
     <Fact>
-    Public Sub GetUpdRecordSet_and_GetArray_m_read_rows()
+    Public Sub GetUpdRecordSet_and_GetArray_m_read_rows_and_report_failure()
         Dim da = Connected()
         Dim dt As New DataTable
         Assert.True(da.GetUpdRecordSet("select Cikkszam from kerCikk where CikkID = @id", "", cDataAcces.QueryOptions.QO_UseText, dt,
@@ -55,6 +55,13 @@ Public Class DataAccessTests
         Assert.True(da.GetArray_m("select AfaKulcs from kerAfa order by AfaID", "", cDataAcces.QueryOptions.QO_UseText, rd))
         Assert.Equal(4, rd.Count)
         Assert.Equal(5.0, CDbl(rd(1)(0)))
+        rd = New Dictionary(Of Integer, DataRow)
+        Assert.True(da.GetArray_m("select AfaKulcs from kerAfa where PenztargepAfakod = @kod", "", cDataAcces.QueryOptions.QO_UseText, rd,
+                                  New ArrayList From {New Object() {"@kod", DbType.AnsiString, 20, "3"}}))
+        Assert.Equal(18.0, CDbl(rd.Values.Single()(0)))
+        g_IsError = False
+        Assert.False(da.GetArray_m("select * from nincs_ilyen", "", cDataAcces.QueryOptions.QO_UseText, rd))
+        Assert.True(g_IsError)
     End Sub
 
     <Fact>
