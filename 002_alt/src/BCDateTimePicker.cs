@@ -34,7 +34,8 @@ namespace alt
 
         protected override void OnPaint(PaintEventArgs e)
         {
-            Graphics g = this.CreateGraphics();
+            // The paint target is used, so a buffer or an image gets the drawing too.
+            Graphics g = e.Graphics;
             // The drop-down button is fixed at 17x16 px on the right edge, whatever the control's
             // height.
             Rectangle dropDownRect = new Rectangle(this.ClientRectangle.Width - 17, 0, 17, 16);
@@ -63,7 +64,6 @@ namespace alt
 
             System.Windows.Forms.ComboBoxRenderer.DrawDropDownButton(g, dropDownRect, comboBoxState);
 
-            g.Dispose();
             backgroundBrush.Dispose();
         }
     }

@@ -57,6 +57,8 @@ namespace alt
             : base(caption_)
         {
             kell_szin = kell_szin_;
+            kell_adatb_path = kell_adatb_path_;
+            icon_nev = icon_nev_p;
             config_file_nev_p = config_file_nev_;
             if (kell_szin_)
             {
@@ -79,8 +81,8 @@ namespace alt
             }
         }
         /// <summary>
-        /// Brings back an open form whose handle matches; calling ShowDialog on a form that is
-        /// already visible throws.
+        /// Brings back an open form whose handle matches. A form that is already visible is shown
+        /// again rather than through ShowDialog, which would throw.
         /// </summary>
         public bool CheckOpened(Form name, int f_Handle, bool modal)
         {
@@ -90,7 +92,7 @@ namespace alt
                 //iterate through
                 if (frm.Handle.ToInt32() == f_Handle)
                 {
-                    if (modal)
+                    if (modal && !frm.Visible)
                     {
                         frm.WindowState = FormWindowState.Normal;
                         frm.ShowDialog();
@@ -258,10 +260,11 @@ namespace alt
             {
                 ertek = (int)dataGridView1.Rows[_row].Cells[_col].Value;
 
-                // The last row is skipped, since the grid's new-row line has no value.
+                // The last row is skipped, since the grid's new-row line has no value; an empty
+                // cell matches nothing.
                 for (i = 0; dataGridView1.Rows.Count - 1 > i; i++)
                 {
-                    if (ertek == (int)dataGridView1.Rows[i].Cells[_col].Value)
+                    if (ertek.Equals(dataGridView1.Rows[i].Cells[_col].Value))
                     {
                         db++;
                     }

@@ -517,7 +517,7 @@ namespace alt
 
         private void dataGridView_mt_Sorted(object sender, EventArgs e)
         {
-            if (dataGridView_mt.CurrentCell != null && dataGridView_mt.CurrentCell.RowIndex > 0)
+            if (dataGridView_mt.CurrentCell != null && dataGridView_mt.CurrentCell.RowIndex >= 0)
             {
                 Sql_detil_osszerak(dataGridView_mt.CurrentCell.RowIndex);
             };
@@ -625,7 +625,7 @@ namespace alt
                 else
                 {
                     arany_d = Math.Round(panel_tf.Width * 100d / panel_also.Width);
-                    if (arany_d > 3d && 100 - (sql_par_detail1.Arany + sql_par_detail3.Arany) > 3)
+                    if (arany_d > 3d && 100 - (arany_d + sql_par_detail3.Arany) > 3)
                     {
                         sql_par_detail1.Arany = (byte)arany_d;
                         sql_par_detail2.Arany = (byte)(100 - (sql_par_detail1.Arany + sql_par_detail3.Arany));

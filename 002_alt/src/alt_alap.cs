@@ -206,7 +206,7 @@ namespace alt
         {
             string r = "";
             // Red gives "FFFF0000", and dropping the first two digits leaves "FF0000".
-            r = cl.ToArgb().ToString("X");
+            r = cl.ToArgb().ToString("X8");
             r = r.Substring(2);
             return r;
         }

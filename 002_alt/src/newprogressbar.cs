@@ -29,11 +29,11 @@ namespace alt
         }
         protected override void OnPaint(PaintEventArgs e)
         {
-            Rectangle rectangle = e.ClipRectangle;
+            Rectangle rectangle = this.ClientRectangle;
             Brush bkColor = new SolidBrush(this.BackColor);
             e.Graphics.FillRectangle(bkColor, this.ClientRectangle);
             Brush color = new SolidBrush(this.ForeColor);
-            // Width grows with Value/Maximum; for example a 200 px clip at 50 of 100 gives 96 px.
+            // Width grows with Value/Maximum; for example a 200 px bar at 50 of 100 gives 96 px.
             // Maximum 0 makes the ratio invalid.
             rectangle.Width = (int)(rectangle.Width * ((double)Value / (double)Maximum)) - 4;
             rectangle.Height = rectangle.Height - 4;

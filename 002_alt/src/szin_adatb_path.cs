@@ -583,7 +583,7 @@ namespace alt
                         {
                             ((DateTimePicker)c).CalendarForeColor = Contr[65].szin_s;
                             ((DateTimePicker)c).BackColor = Contr[69].szin_s;
-                            ((DateTimePicker)c).CalendarTrailingForeColor = Contr[11].szin_s;
+                            ((DateTimePicker)c).CalendarTrailingForeColor = Contr[68].szin_s;
                             ((DateTimePicker)c).CalendarMonthBackground = Contr[69].szin_s;
                             ((DateTimePicker)c).CalendarTitleBackColor = Contr[67].szin_s;
                             ((DateTimePicker)c).CalendarTitleForeColor = Contr[66].szin_s;
@@ -598,7 +598,7 @@ namespace alt
                         {
                             ((BCDateTimePicker)c).CalendarForeColor = Contr[65].szin_s;
                             ((BCDateTimePicker)c).BackColor = Contr[69].szin_s;
-                            ((BCDateTimePicker)c).CalendarTrailingForeColor = Contr[11].szin_s;
+                            ((BCDateTimePicker)c).CalendarTrailingForeColor = Contr[68].szin_s;
                             ((BCDateTimePicker)c).CalendarMonthBackground = Contr[69].szin_s;
                             ((BCDateTimePicker)c).CalendarTitleBackColor = Contr[67].szin_s;
                             ((BCDateTimePicker)c).CalendarTitleForeColor = Contr[66].szin_s;
@@ -618,7 +618,7 @@ namespace alt
                         {
                             ((MonthCalendar)c).ForeColor = Contr[65].szin_s;
                             ((MonthCalendar)c).BackColor = Contr[69].szin_s;
-                            ((MonthCalendar)c).TrailingForeColor = Contr[11].szin_s;
+                            ((MonthCalendar)c).TrailingForeColor = Contr[68].szin_s;
                             ((MonthCalendar)c).TitleBackColor = Contr[67].szin_s;
                             ((MonthCalendar)c).TitleForeColor = Contr[66].szin_s;
                         }

@@ -79,11 +79,11 @@ namespace alt
             }
             config_file_nev_itt = System.IO.Path.Combine(config_file_dir, config_file_nev_p);
             // For an existing file the user "System" is added when absent and then read;
-            // xml_create1 returns true only when that user was already there.
+            // xml_create1 returns true only when that user was already there. Defaults are
+            // prepared first, as for a new file, for the colours the file does not hold yet.
             if (File.Exists(config_file_nev_itt))
             {
-                if (szin_adat_ == szin_adatb_e.kell_adatb)
-                    default_ment_tools();
+                default_ment_tools();
                 if (xml_create1(adatbazis_path_p, "System"))
                 {
                     xmlFelhaszn_path_szin("System", adatbazis_path_p, false);
@@ -450,7 +450,9 @@ namespace alt
                                         case szin_adatb_e.kell_szin_mas_user:
                                             technode = fnode.SelectNodes("Path");
                                             technode = fnode.ChildNodes;
-                                            szin_upd(technode, 1);
+                                            // From the first child: szin_upd matches by name, so a
+                                            // Path child, when there is one, is passed over.
+                                            szin_upd(technode, 0);
                                             szin_ins_node(ref doc, fnode);
                                             break;
                                     }

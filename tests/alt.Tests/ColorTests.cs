@@ -11,8 +11,8 @@ using KnownColors = alt.TanColorTable.KnownColors;
 /// <summary>A1-A3: colouring a form, the settings file, the default strip colours.</summary>
 public class ColorTests
 {
-    static ColorSettings Settings(string icon = "") =>
-        new ColorSettings(true, false, icon, "", "Teszt", Boxes.TempFile("szinek.xml"));
+    static ColorSettings Settings(string icon = "", string file = null) =>
+        new ColorSettings(true, false, icon, "", "Teszt", file ?? Boxes.TempFile("szinek.xml"));
 
     [Fact]
     public void Palette_reaches_every_control_kind_and_the_strip_renderers()
@@ -102,6 +102,29 @@ public class ColorTests
         var again = new ColorSettings(true, true, "", "", "Teszt", file).xml_kezelo_;
         Assert.Equal(Color.Red, again.Contr[0].szin_s);
         Assert.Equal(@"D:\adat\ceg.mdb", again.adatbazis_path);
+    }
+
+    [Fact]
+    public void Existing_file_gets_default_colours_and_another_users_colours_are_updated_in_place()
+    {
+        string file = Boxes.TempFile("szinek.xml");
+        var x = Settings(file: file).xml_kezelo_;
+        XElement Colour(string name) => XDocument.Load(file).Root.Element("Felhaszn").Element(name);
+        string fresh = Colour("Menu_ToolStripDropDownBackground").ToString();
+        var doc = XDocument.Load(file);
+        doc.Root.Element("Felhaszn").Element("Menu_ToolStripDropDownBackground").Remove();
+        doc.Save(file);
+        Settings(file: file);
+        Assert.Equal(fresh, Colour("Menu_ToolStripDropDownBackground").ToString());
+
+        // The user has colours and no Path.
+        x.szin_adat = szin_adatb_e.kell_szin_mas_user;
+        x.xml_szin_tomb_nullaz(false);
+        x.Contr[0].szin_s = Color.Red;
+        x.Contr[0].uj_control_szin = true;
+        x.xmlFelhaszn_path_szin("SYSTEM", "", true);
+        Assert.Equal("Red", (string)Colour("Form_backcolor").Element("nev"));
+        Assert.Single(XDocument.Load(file).Root.Element("Felhaszn").Elements("Form_backcolor"));
     }
 
     [Fact]

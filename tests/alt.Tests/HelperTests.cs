@@ -56,6 +56,9 @@ public class HelperTests
         Assert.Equal(2, db);
         Assert.Empty(Boxes.Answer(() => db = cs.grid_mezo_ertek_dupla(grid, "Dupla!", 1, 0)));
         Assert.Equal(1, db);
+        grid.Rows.Add(null, "bb");
+        Assert.Empty(Boxes.Answer(() => db = cs.grid_mezo_ertek_dupla(grid, "Dupla!", 1, 0)));
+        Assert.Equal(1, db);
 
         cs.rendez_grid(grid, 0, 1);
         Assert.Equal("a", grid.Rows[0].Cells[1].Value);
@@ -113,6 +116,8 @@ public class HelperTests
             f.WindowState = FormWindowState.Minimized;
             Assert.True(cs.CheckOpened(f, f.Handle.ToInt32(), false));
             Assert.Equal(FormWindowState.Normal, f.WindowState);
+            Assert.True(cs.CheckOpened(f, f.Handle.ToInt32(), true));
+            Assert.True(f.Visible);
             Assert.False(cs.CheckOpened(f, f.Handle.ToInt32() + 12345, false));
         }
     }
