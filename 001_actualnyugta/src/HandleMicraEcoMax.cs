@@ -38,7 +38,7 @@ namespace actual_nyugta
         public static vb_alt.cLogger g_Logger;
 
         private static bool pP_szemafor = false;
-        private static bool pP_firss_adat = false;
+        private static bool pP_friss_adat = false;
         private static bool pP_lezart_nyugta = true;
         private static uint pP_DLLDebugMode = 0;
         private static bool pP_Ean_Null = false;
@@ -55,8 +55,8 @@ namespace actual_nyugta
 
         public bool P_friss_adat
         {
-            get { return HandleMicraEcoMax.pP_firss_adat; }
-            set { HandleMicraEcoMax.pP_firss_adat = value; }
+            get { return HandleMicraEcoMax.pP_friss_adat; }
+            set { HandleMicraEcoMax.pP_friss_adat = value; }
         }
 
         public static bool P_nyugta_lezart
@@ -103,9 +103,9 @@ namespace actual_nyugta
          
         public static string err_msg = "";
 
-        public static System.Collections.ArrayList myAL = new System.Collections.ArrayList();
-        public static System.Collections.ArrayList myAL_S = new System.Collections.ArrayList();
-        public static System.Collections.ArrayList myAL_F = new System.Collections.ArrayList();       
+        public static System.Collections.ArrayList Fej_sql_param = new System.Collections.ArrayList();
+        public static System.Collections.ArrayList Sor_sql_param = new System.Collections.ArrayList();
+        public static System.Collections.ArrayList Fizmod_sql_param = new System.Collections.ArrayList();       
 
         public delegate void XHandleError(uint ErrorNumber);        
         public delegate void XHandleEventExt(uint TypeOfEvent, string CustomerCardBarcode,
@@ -121,7 +121,7 @@ namespace actual_nyugta
         /// while the native DLL still holds their function pointers as callbacks; passing a
         /// temporary delegate would leave the register calling freed code.
         /// </summary>
-        private static XHandleError F2 = new XHandleError(HandleError);
+        private static XHandleError ErrorCallback = new XHandleError(HandleError);
         public static string P_AP_szam = "TEST";
         //Nyugta sorszamok
         public static int nyugta_sorszam = 0;
@@ -136,10 +136,10 @@ namespace actual_nyugta
         public static Dictionary<string, CikkNevBarcode> Cikk_n_b_m;
        
         /// <summary>
-        /// This delegate is kept static for the same reason as F2: it must outlive every callback
-        /// the DLL makes after csInitializeOpenedPLUExt.
+        /// This delegate is kept static for the same reason as ErrorCallback: it must outlive every
+        /// callback the DLL makes after csInitializeOpenedPLUExt.
         /// </summary>
-        private static XHandleEventExt F1Ext = new XHandleEventExt(HandleEventExt);
+        private static XHandleEventExt EventExtCallback = new XHandleEventExt(HandleEventExt);
 
         //fizetési módok lista
         public static Dictionary<Int32,Fizmod> Fizmod_a;
@@ -178,7 +178,7 @@ namespace actual_nyugta
 
             // A return value of 0 means success; any other value is passed to ErrorMsg as the
             // error code.
-            A = (uint)csInitializeOpenedPLUExt(ref P, F1Ext, F2);
+            A = (uint)csInitializeOpenedPLUExt(ref P, EventExtCallback, ErrorCallback);
            B = (A == 0);
             if (!B)
             {
@@ -227,7 +227,7 @@ namespace actual_nyugta
             myS.ParameterName = "@PenztargepFejID";
             myS.SourceColumn = "@PenztargepFejID";
 
-            myAL.Add(myS);
+            Fej_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -237,7 +237,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@NyugtaSorszam";
             myS.Size = 20;
 
-            myAL.Add(myS);
+            Fej_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -247,7 +247,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@PenztargepKod";
             myS.Size = 20;
 
-            myAL.Add(myS);
+            Fej_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -257,7 +257,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@PenztrgepStorno";
             myS.Size = 1;
 
-            myAL.Add(myS);
+            Fej_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -268,7 +268,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@PComputerName";
             myS.Size = 150;
 
-            myAL.Add(myS);
+            Fej_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -278,7 +278,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@FizmodKod";
             myS.Size = 20;
 
-            myAL.Add(myS);
+            Fej_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -287,7 +287,7 @@ namespace actual_nyugta
             myS.ParameterName = "@UserId";
             myS.SourceColumn = "@UserId";            
 
-            myAL.Add(myS);
+            Fej_sql_param.Add(myS);
             
             //Fizmodok foglalata
 
@@ -298,7 +298,7 @@ namespace actual_nyugta
             myS.ParameterName = "@PenztargepFizmodID";
             myS.SourceColumn = "@PenztargepFizmodID";
 
-            myAL_F.Add(myS);
+            Fizmod_sql_param.Add(myS);
 
             myS = new Sql_param();           
 
@@ -307,7 +307,7 @@ namespace actual_nyugta
             myS.ParameterName = "@PenztargepFejID";
             myS.SourceColumn = "@PenztargepFejID";
 
-            myAL_F.Add(myS);
+            Fizmod_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -317,7 +317,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@FizmodKod";
             myS.Size = 20;
 
-            myAL_F.Add(myS);
+            Fizmod_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -327,7 +327,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@BruttoOsszeg";
             myS.Size = 4;
 
-            myAL_F.Add(myS);
+            Fizmod_sql_param.Add(myS);
 
             //Sor foglalat
 
@@ -338,7 +338,7 @@ namespace actual_nyugta
             myS.ParameterName = "@PenztargepSorID";
             myS.SourceColumn = "@PenztargepSorID";
 
-            myAL_S.Add(myS);
+            Sor_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -347,7 +347,7 @@ namespace actual_nyugta
             myS.ParameterName = "@PenztargepFejID";
             myS.SourceColumn = "@PenztargepFejID";
 
-            myAL_S.Add(myS);
+            Sor_sql_param.Add(myS);
 
 
             myS = new Sql_param();
@@ -358,7 +358,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@Sorszam";
             myS.Size = 4;
 
-            myAL_S.Add(myS);
+            Sor_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -368,7 +368,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@PCikkID";
             myS.Size = 4;
 
-            myAL_S.Add(myS);
+            Sor_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -378,7 +378,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@Mennyiseg";
             myS.Size = 4;
 
-            myAL_S.Add(myS);
+            Sor_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -388,7 +388,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@Egysegar";
             myS.Size = 4;
 
-            myAL_S.Add(myS);
+            Sor_sql_param.Add(myS);
 
             myS = new Sql_param();
 
@@ -398,7 +398,7 @@ namespace actual_nyugta
             myS.SourceColumn = "@IsStorno";
             myS.Size = 1;
 
-            myAL_S.Add(myS);
+            Sor_sql_param.Add(myS);
   
         }
 
@@ -437,7 +437,7 @@ namespace actual_nyugta
                 case EVENT_ONLINE_BUFFER://Online adat                   
 
                     U = Buffer_tolt(false);
-                    pP_firss_adat = true;
+                    pP_friss_adat = true;
                     if (U == 2)
                     {
                         if (DLLDebugMode == 1)
@@ -453,7 +453,7 @@ namespace actual_nyugta
 
                 case EVENT_POSITION_BUFFER://Lezart adat
                     U = Buffer_tolt(true);
-                    pP_firss_adat = true;
+                    pP_friss_adat = true;
                     pP_lezart_nyugta = true;
                     if (U == 2)
                     {
@@ -668,27 +668,27 @@ namespace actual_nyugta
         /// BUFFER.BAK and the shared connection until it sets this again, so the next close and
         /// the next barcode lookup wait for it.
         /// </summary>
-        public static System.Threading.ManualResetEvent signalX = new System.Threading.ManualResetEvent(true);
+        public static System.Threading.ManualResetEvent mentes_kesz = new System.Threading.ManualResetEvent(true);
 
         public static void Sql_param_tolt()
         {
             Thread_micra my_p = new Thread_micra();
-            signalX.WaitOne();
-            signalX.Reset();
+            mentes_kesz.WaitOne();
+            mentes_kesz.Reset();
 
             HandleMicraEcoMax.Copy_cikk();
-            my_p.eventX = signalX;
+            my_p.mentes_kesz = mentes_kesz;
 
             // Queue the task and data
             try
             {
-                // The worker signals signalX when it finishes; this call returns before the save
-                // is done.
+                // The worker signals mentes_kesz when it finishes; this call returns before the
+                // save is done.
                 System.Threading.ThreadPool.QueueUserWorkItem(new System.Threading.WaitCallback(my_p.Sql_rogzit));
             }
             catch (NotSupportedException)
             {
-                signalX.Set();
+                mentes_kesz.Set();
                 if (DLLDebugMode == 1)
                 {
                     string T = "Nem támogatott op. rendszer. Nem Windows 2000";
@@ -728,7 +728,7 @@ namespace actual_nyugta
 
     public class Thread_micra
     {        
-        public System.Threading.ManualResetEvent eventX;
+        public System.Threading.ManualResetEvent mentes_kesz;
 
         /// <summary>
         /// The column number is put into the message so the field of BUFFER.TXT that failed to
@@ -933,7 +933,7 @@ namespace actual_nyugta
                 dt_micra.ins_nyugta_cikk(nyugta_sorszam1, nyugta_sorszam2);
             }
             // The event is set whether or not the save ran, so a waiter is always released.
-            eventX.Set();
+            mentes_kesz.Set();
         }
     }
 }

@@ -395,7 +395,7 @@ namespace actual_nyugta
                 //Temp adatbázis kapcsolat, ha nem nyitva akkor meg kell nyitni 
                 //Pickistlist connstring van az actualban
                 //A háttérben futó nyugta mentés tranzakciója ugyanezt a kapcsolatot használja, annak végét meg kell várni
-                HandleMicraEcoMax.signalX.WaitOne();
+                HandleMicraEcoMax.mentes_kesz.WaitOne();
                 if (DbConnection1.State == ConnectionState.Closed)
                 {
                     DbConnection1.ConnectionString = sConnString;//Connstring picklistlist vagy adminnál levő
@@ -525,14 +525,14 @@ namespace actual_nyugta
 
 
         //Sqlparameterek beállítása 
-        static void Sql_param_tolt(ArrayList myAL_, ref SqlCommand cm)
+        static void Sql_param_tolt(ArrayList sql_param_lista, ref SqlCommand cm)
         {
-            for (int i = 0; myAL_.Count > i; i++)
+            for (int i = 0; sql_param_lista.Count > i; i++)
             {
-                cm.Parameters.Add(((Sql_param)myAL_[i]).ParameterName,
-                    ((Sql_param)myAL_[i]).DbType, ((Sql_param)myAL_[i]).Size,
-                    ((Sql_param)myAL_[i]).SourceColumn);
-                cm.Parameters[i].Direction = ((Sql_param)myAL_[i]).Direction;
+                cm.Parameters.Add(((Sql_param)sql_param_lista[i]).ParameterName,
+                    ((Sql_param)sql_param_lista[i]).DbType, ((Sql_param)sql_param_lista[i]).Size,
+                    ((Sql_param)sql_param_lista[i]).SourceColumn);
+                cm.Parameters[i].Direction = ((Sql_param)sql_param_lista[i]).Direction;
             }
         }
 
@@ -620,7 +620,7 @@ namespace actual_nyugta
                 cm.CommandType = CommandType.StoredProcedure;
                 cm.CommandText = "Kr_InsPenztargepFej";
 
-                Sql_param_tolt(HandleMicraEcoMax.myAL, ref cm);
+                Sql_param_tolt(HandleMicraEcoMax.Fej_sql_param, ref cm);
 
                 //Fejrekod beírása
                 cm.Parameters[1].Value = Nyugta_sorszam;            //Nyugtaszám form+pic
@@ -656,7 +656,7 @@ namespace actual_nyugta
 
                         cm.Parameters.Clear();
                         cm.CommandText = "Kr_InsPenztargepFizmod";
-                        Sql_param_tolt(HandleMicraEcoMax.myAL_F, ref cm);
+                        Sql_param_tolt(HandleMicraEcoMax.Fizmod_sql_param, ref cm);
 
                         for(int i = 0; HandleMicraEcoMax.Fizmod_a.Count > i; i++ )
                         {
@@ -672,7 +672,7 @@ namespace actual_nyugta
                 //Tételek beírása
                 cm.Parameters.Clear();
                 cm.CommandText = "Kr_InsPenztargepTetel";
-                Sql_param_tolt(HandleMicraEcoMax.myAL_S, ref cm);
+                Sql_param_tolt(HandleMicraEcoMax.Sor_sql_param, ref cm);
 
                 for (int i = 0; HandleMicraEcoMax.oba_m.Count > i; i++)
                 {

@@ -37,9 +37,9 @@ static class Nyugta
         HandleMicraEcoMax.err_msg = "";
         HandleMicraEcoMax.P_nyugta_lezart = true;
         HandleMicraEcoMax.PGEP_TIZEDESEK_SZAMA = 3;
-        HandleMicraEcoMax.myAL.Clear();
-        HandleMicraEcoMax.myAL_F.Clear();
-        HandleMicraEcoMax.myAL_S.Clear();
+        HandleMicraEcoMax.Fej_sql_param.Clear();
+        HandleMicraEcoMax.Fizmod_sql_param.Clear();
+        HandleMicraEcoMax.Sor_sql_param.Clear();
         dt_micra.gstrDataSource = Server;
     }
 

@@ -153,7 +153,7 @@ public class RegisterTests
         HandleMicraEcoMax.oba_m[0] = new OnlineBufferItem { NumberOfPosition = 1, TypeOfPosition = 1, QuantityOfSale = "0.500", ValueAfterDiscSurch = "210.50", Barcode = "5991234000011" };
         HandleMicraEcoMax.Cikk_n_b_m["5991234000011"] = new CikkNevBarcode { CikkId = 1 };
         string buffer = Path.Combine(Nyugta.Dir, "BUFFER.TXT");
-        var save = new Thread_micra { eventX = new System.Threading.ManualResetEvent(false) };
+        var save = new Thread_micra { mentes_kesz = new System.Threading.ManualResetEvent(false) };
         // Without a payment line there is no receipt number: the save is refused before it starts.
         File.WriteAllText(buffer, "#\t1\t9\t2026.12.16 10:00:00\t211\r\n");
         save.Sql_rogzit(null);
