@@ -164,7 +164,7 @@ namespace actual_nyugta
         {
             g_Logger = new vb_alt.cLogger();
             g_Logger.User = "";
-            g_Logger.Program = Application.ProductName; ;
+            g_Logger.Program = Application.ProductName;
             g_Logger.System_Renamed = dt_micra.host_name;
             g_Logger.LogFile = nyugta_sorszam_txt_path + "\\" + Logfile_micra;
             g_Logger.DateFormat = "yyyy.MM.dd HH:mm:ss";
@@ -178,7 +178,7 @@ namespace actual_nyugta
 
             // A return value of 0 means success; any other value is passed to ErrorMsg as the
             // error code.
-            A = (uint)csInitializeOpenedPLUExt(ref P, EventExtCallback, ErrorCallback);
+            A = csInitializeOpenedPLUExt(ref P, EventExtCallback, ErrorCallback);
            B = (A == 0);
             if (!B)
             {
@@ -555,7 +555,6 @@ namespace actual_nyugta
             string S="";
             string[] ST = new string[0];
             int ST_int =0;
-            uint U = 0;
             string file_path = HandleMicraEcoMax.nyugta_sorszam_txt_path + "\\KOMENT.TXT";
 
             if (File.Exists(file_path))
@@ -616,7 +615,6 @@ namespace actual_nyugta
             OnlineBufferItem oba1;
             oba1 = new OnlineBufferItem();
             byte U = 0;
-            string T = "";
 
             // oba_ is rebuilt from index 0 on every event, so its keys always run 0..Count-1
             // without gaps; Copy_cikk indexes oba_[i] and relies on that.
@@ -801,7 +799,7 @@ namespace actual_nyugta
                             // Payment lines are tab-separated. Column 3 is the payment type id,
                             // column 5 set to "1" marks a negative amount, and column 6 is the
                             // amount.
-                            ST = ((string)buff_AR[(int)i]).Split('\t');
+                            ST = ((string)buff_AR[i]).Split('\t');
                             ST_int = ST[3];
                             B = Int32.TryParse(ST_int, out ST_fiz_id);
                             if (!B)
@@ -838,16 +836,16 @@ namespace actual_nyugta
                         // non-positive one are remembered.
                         for (i = 0; HandleMicraEcoMax.Fizmod_a.Count > i; i++)
                         {
-                            fizmodk = HandleMicraEcoMax.Fizmod_a[(Int32)i];
+                            fizmodk = HandleMicraEcoMax.Fizmod_a[i];
                             if (fizmodk.FizmodId == 1)
                             {
                                 if (fizmodk.Osszeg > 0)
                                 {
-                                    cash_id = (int)i;
+                                    cash_id = i;
                                 }
                                 else
                                 {
-                                    cash_id_n = (int)i;
+                                    cash_id_n = i;
                                 }
                             }
                         }
@@ -857,10 +855,9 @@ namespace actual_nyugta
                         // entry leaves a gap in the keys of Fizmod_a.
                         if (cash_id >= 0 && cash_id_n >= 0)
                         {
-                            fizmodk = new Fizmod();
-                            fizmodk = HandleMicraEcoMax.Fizmod_a[(Int32)cash_id];
-                            fizmodk.Osszeg = HandleMicraEcoMax.Fizmod_a[(Int32)cash_id].Osszeg + HandleMicraEcoMax.Fizmod_a[(Int32)cash_id_n].Osszeg;
-                            HandleMicraEcoMax.Fizmod_a[(Int32)cash_id] = fizmodk;
+                            fizmodk = HandleMicraEcoMax.Fizmod_a[cash_id];
+                            fizmodk.Osszeg = HandleMicraEcoMax.Fizmod_a[cash_id].Osszeg + HandleMicraEcoMax.Fizmod_a[cash_id_n].Osszeg;
+                            HandleMicraEcoMax.Fizmod_a[cash_id] = fizmodk;
                             HandleMicraEcoMax.Fizmod_a.Remove(cash_id_n);
                         }
 

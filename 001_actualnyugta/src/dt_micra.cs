@@ -202,12 +202,10 @@ namespace actual_nyugta
             //Hostname lekérdezése
             host_name = basUtils.GetComputerName();
             if (string.IsNullOrEmpty(host_name))
-            {
-                {   //Hostname nem letezik,
-                    basUtils.ErrorMsg(1001, "Nem lehetett megállapítani a számítógép nevét.", "Sql_mirca_param",
-                        class_name, "");
-                    return bOk;
-                }
+            {   //Hostname nem letezik,
+                basUtils.ErrorMsg(1001, "Nem lehetett megállapítani a számítógép nevét.", "Sql_mirca_param",
+                    class_name, "");
+                return bOk;
             }
 
 
@@ -216,18 +214,18 @@ namespace actual_nyugta
             //1 - EÖ
             //2 - Online
             //defalt only csak nyugta
-            P.CustomerCardOffline = 0;
-            P.CustomerCardOnline = 0;
+            P.CustomerCardOffline = HandleMicraEcoMax.CustomerCardOffline;
+            P.CustomerCardOnline = HandleMicraEcoMax.CustomerCardOnline;
             //Storno offline
-            P.StornoInPositionBuffer = 0;
+            P.StornoInPositionBuffer = HandleMicraEcoMax.StornoInPositionBuffer;
             //Text if article is not found
-            P.TextForArticleNotFound = "Nincs cikk";
+            P.TextForArticleNotFound = HandleMicraEcoMax.TextForArticleNotFound;
             //Karok 0,1,2
-            P.CardsInPositionBuffer = 1;            //Plugin, előfotal beállításait már nem kell küldeni. (EÖ)
+            P.CardsInPositionBuffer = HandleMicraEcoMax.CardsInPositionBuffer; //Plugin, előfotal beállításait már nem kell küldeni. (EÖ)
             P.DLLDebugMode = HandleMicraEcoMax.DLLDebugMode;//HandleMicra..static
             P.SerialPortNumber = 7;
             P.TransmissionSpeed = 19200;
-            P.PaymentsInPositionBuffer = 1;         //EÖ
+            P.PaymentsInPositionBuffer = HandleMicraEcoMax.PaymentsInPositionBuffer; //EÖ
             //1 - Transmit all at the end of receipt
             //2 - Transmit each SaleSCS component needed for receipt processing
             P.Mode = 2;                             //Csak nyugta
@@ -584,7 +582,7 @@ namespace actual_nyugta
                 //Connectin objekt beállítés parancsnak
                 cm.Connection = DbConnection1;
                 
-                bKell_e_nyugta_sorszam = HandleMicraEcoMax.P_nyugta_lezart == false ? true : false;
+                bKell_e_nyugta_sorszam = !HandleMicraEcoMax.P_nyugta_lezart;
 
                 //Nyugta sorszám képzése
                 if (HandleMicraEcoMax.P_nyugta_lezart == false)
