@@ -53,12 +53,12 @@ namespace alt
         {
             caption = "Program";
         }
-        public ColorSettings(bool kell_szin_, bool kell_adatb_path_, string icon_nev_p, string adatb_path_, string caption_, string config_file_nev_) 
+        public ColorSettings(bool kell_szin_, bool kell_adatb_path_, string icon_nev_, string adatb_path_, string caption_, string config_file_nev_) 
             : base(caption_)
         {
             kell_szin = kell_szin_;
             kell_adatb_path = kell_adatb_path_;
-            icon_nev = icon_nev_p;
+            icon_nev = icon_nev_;
             config_file_nev_p = config_file_nev_;
             if (kell_szin_)
             {
@@ -69,7 +69,7 @@ namespace alt
 
                 xml_kezelo_.caption = caption_;
 
-                xml_kezelo_.icon_nev = icon_nev_p;
+                xml_kezelo_.icon_nev = icon_nev_;
             }
             else
             {

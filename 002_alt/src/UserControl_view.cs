@@ -130,7 +130,7 @@ namespace alt
                     ad_tf.SelectCommand = ccommand_tf;
                     ad_tf.SelectCommand.CommandText = ssql_dt1;
                     // OLE DB binds parameters by position, so this single value fills the one "?"
-                    // that Sql_detil_osszerak appends to the query text. A null relation value is
+                    // that Sql_detail_osszerak appends to the query text. A null relation value is
                     // sent as DBNull.
                     ad_tf.SelectCommand.Parameters.AddWithValue("@rele", rele_dt1 ?? DBNull.Value);
                     ad_tf.SelectCommand.Connection = oleDbConnection1;
@@ -171,7 +171,7 @@ namespace alt
             }
         }
 
-        private void Sql_detil_osszerak(int id)
+        private void Sql_detail_osszerak(int id)
         {
             string ssql_dt1 = "";
             string ssql_dt2 = "";
@@ -263,10 +263,10 @@ namespace alt
                         l_osszrekszam.ForeColor = l_osszrekszam.BackColor;
                         l_osszrekszam.BackColor = szin;
                         // This order matters. The main columns must exist before
-                        // Sql_detil_osszerak reads cells by name, and the detail columns are built
+                        // Sql_detail_osszerak reads cells by name, and the detail columns are built
                         // after it.
                         Fejlec_megnev_dt(true);
-                        Sql_detil_osszerak(id);
+                        Sql_detail_osszerak(id);
                         Fejlec_megnev_dt(false);
                         dataGridView_mt.AutoResizeColumnHeadersHeight();
                         dataGridView_elorefoglalt.AutoResizeColumnHeadersHeight();
@@ -295,7 +295,7 @@ namespace alt
                         // falls back to the first row.
                         if (dataGridView_mt.Rows.Count <= sor_index) sor_index = 0;
                         dataGridView_mt.Rows[sor_index].Cells[oszlop_index].Selected = true;
-                        Sql_detil_osszerak(sor_index);
+                        Sql_detail_osszerak(sor_index);
                     };
                     // The count shows the grid's row count after binding, which is the number of
                     // records the main query returned.
@@ -319,51 +319,51 @@ namespace alt
         /// This copies one Fejlec description onto a text column: caption, name, bound field,
         /// colours, format, alignment and width.
         /// </summary>
-        private DataGridViewTextBoxColumn Fejlec_megnev_tipTXB(Fejlec Fejl, DataGridViewTextBoxColumn culumn_dtg)
+        private DataGridViewTextBoxColumn Fejlec_megnev_tipTXB(Fejlec Fejl, DataGridViewTextBoxColumn column_dtg)
         {
-            culumn_dtg.HeaderText = Fejl.megnev;
-            culumn_dtg.Name = Fejl.adatbazisnev;
-            culumn_dtg.DataPropertyName = Fejl.adatbazisnev;
+            column_dtg.HeaderText = Fejl.megnev;
+            column_dtg.Name = Fejl.adatbazisnev;
+            column_dtg.DataPropertyName = Fejl.adatbazisnev;
             // Colours are applied only when a fore colour is given, and the back colour is set
             // together with it.
             if (!Fejl.forecolor.IsEmpty)
             {
-                culumn_dtg.DefaultCellStyle.ForeColor = Fejl.forecolor;
-                culumn_dtg.DefaultCellStyle.BackColor = Fejl.backcolor;
+                column_dtg.DefaultCellStyle.ForeColor = Fejl.forecolor;
+                column_dtg.DefaultCellStyle.BackColor = Fejl.backcolor;
             };
             // A format string forces right alignment, and in that case igazitas is ignored.
             if (Fejl.formazas != "")
             {
-                culumn_dtg.DefaultCellStyle.Format =  Fejl.formazas;
-                culumn_dtg.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight;
+                column_dtg.DefaultCellStyle.Format =  Fejl.formazas;
+                column_dtg.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight;
             };
-            if ((Fejl.igazitas != DataGridViewContentAlignment.NotSet) && (Fejl.formazas == ""))  culumn_dtg.DefaultCellStyle.Alignment = Fejl.igazitas;
+            if ((Fejl.igazitas != DataGridViewContentAlignment.NotSet) && (Fejl.formazas == ""))  column_dtg.DefaultCellStyle.Alignment = Fejl.igazitas;
             // A width of 0 keeps the grid's default column width.
-            if (Fejl.meret != 0)                culumn_dtg.Width = Fejl.meret;
-            return (culumn_dtg);
+            if (Fejl.meret != 0)                column_dtg.Width = Fejl.meret;
+            return (column_dtg);
         }
 
         /// <summary>
         /// This does the same as Fejlec_megnev_tipTXB, but for check box columns.
         /// </summary>
-        private DataGridViewCheckBoxColumn Fejlec_megnev_tipBIT(Fejlec Fejl, DataGridViewCheckBoxColumn culumn_dtg)
+        private DataGridViewCheckBoxColumn Fejlec_megnev_tipBIT(Fejlec Fejl, DataGridViewCheckBoxColumn column_dtg)
         {
-            culumn_dtg.HeaderText = Fejl.megnev;
-            culumn_dtg.Name = Fejl.adatbazisnev;
-            culumn_dtg.DataPropertyName = Fejl.adatbazisnev;
+            column_dtg.HeaderText = Fejl.megnev;
+            column_dtg.Name = Fejl.adatbazisnev;
+            column_dtg.DataPropertyName = Fejl.adatbazisnev;
             if (!Fejl.forecolor.IsEmpty)
             {
-                culumn_dtg.DefaultCellStyle.ForeColor = Fejl.forecolor;
-                culumn_dtg.DefaultCellStyle.BackColor = Fejl.backcolor;
+                column_dtg.DefaultCellStyle.ForeColor = Fejl.forecolor;
+                column_dtg.DefaultCellStyle.BackColor = Fejl.backcolor;
             };
             if (Fejl.formazas != "")
             {
-                culumn_dtg.DefaultCellStyle.Format =  Fejl.formazas;
-                culumn_dtg.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight;
+                column_dtg.DefaultCellStyle.Format =  Fejl.formazas;
+                column_dtg.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight;
             };
-            if ((Fejl.igazitas != DataGridViewContentAlignment.NotSet) && (Fejl.formazas == "")) culumn_dtg.DefaultCellStyle.Alignment = Fejl.igazitas;
-            if (Fejl.meret != 0)                culumn_dtg.Width = Fejl.meret;
-            return (culumn_dtg);
+            if ((Fejl.igazitas != DataGridViewContentAlignment.NotSet) && (Fejl.formazas == "")) column_dtg.DefaultCellStyle.Alignment = Fejl.igazitas;
+            if (Fejl.meret != 0)                column_dtg.Width = Fejl.meret;
+            return (column_dtg);
         }
 
         /// <summary>
@@ -381,8 +381,8 @@ namespace alt
                     adattip = Fejlec_m[j].adattip;
                     if (adattip == "CheckBox")
                     {
-                        DataGridViewCheckBoxColumn culumn_dtg = new DataGridViewCheckBoxColumn();
-                        dataGridView_mt.Columns.Add(Fejlec_megnev_tipBIT(Fejlec_m[j] , culumn_dtg));
+                        DataGridViewCheckBoxColumn column_dtg = new DataGridViewCheckBoxColumn();
+                        dataGridView_mt.Columns.Add(Fejlec_megnev_tipBIT(Fejlec_m[j] , column_dtg));
                     }
                     else
                     {
@@ -406,8 +406,8 @@ namespace alt
                             adattip = sql_par_detail1.Fejlec_v[j].adattip;
                             if (adattip == "CheckBox")
                             {
-                                DataGridViewCheckBoxColumn culumn_dtg = new DataGridViewCheckBoxColumn();
-                                dataGridView_termekf.Columns.Add(Fejlec_megnev_tipBIT(sql_par_detail1.Fejlec_v[j] , culumn_dtg));
+                                DataGridViewCheckBoxColumn column_dtg = new DataGridViewCheckBoxColumn();
+                                dataGridView_termekf.Columns.Add(Fejlec_megnev_tipBIT(sql_par_detail1.Fejlec_v[j] , column_dtg));
                             }
                             else
                             {
@@ -426,8 +426,8 @@ namespace alt
                             adattip = sql_par_detail3.Fejlec_v[j].adattip;
                             if (adattip == "CheckBox")
                             {
-                                DataGridViewCheckBoxColumn culumn_dtg = new DataGridViewCheckBoxColumn();
-                                dataGridView_rendelt.Columns.Add(Fejlec_megnev_tipBIT(sql_par_detail3.Fejlec_v[j] , culumn_dtg));
+                                DataGridViewCheckBoxColumn column_dtg = new DataGridViewCheckBoxColumn();
+                                dataGridView_rendelt.Columns.Add(Fejlec_megnev_tipBIT(sql_par_detail3.Fejlec_v[j] , column_dtg));
                             }
                             else
                             {
@@ -445,8 +445,8 @@ namespace alt
                             adattip = sql_par_detail2.Fejlec_v[j].adattip;
                             if (adattip == "CheckBox")
                             {
-                                DataGridViewCheckBoxColumn culumn_dtg = new DataGridViewCheckBoxColumn();
-                                dataGridView_elorefoglalt.Columns.Add(Fejlec_megnev_tipBIT(sql_par_detail2.Fejlec_v[j] , culumn_dtg));
+                                DataGridViewCheckBoxColumn column_dtg = new DataGridViewCheckBoxColumn();
+                                dataGridView_elorefoglalt.Columns.Add(Fejlec_megnev_tipBIT(sql_par_detail2.Fejlec_v[j] , column_dtg));
                             }
                             else
                             {
@@ -501,7 +501,7 @@ namespace alt
         private void dataGridView_mt_CellClick(object sender, DataGridViewCellEventArgs e)
         {
             // Header clicks report a RowIndex of -1 and do not load details.
-            if (!(e.RowIndex < 0)) Sql_detil_osszerak(e.RowIndex);
+            if (!(e.RowIndex < 0)) Sql_detail_osszerak(e.RowIndex);
         }
 
         /// <summary>
@@ -512,14 +512,14 @@ namespace alt
         {
             if (dataGridView_mt.CurrentRow == null) return;
             int sor = dataGridView_mt.CurrentRow.Index;
-            if (!(sor < 0)) Sql_detil_osszerak(sor);
+            if (!(sor < 0)) Sql_detail_osszerak(sor);
         }
 
         private void dataGridView_mt_Sorted(object sender, EventArgs e)
         {
             if (dataGridView_mt.CurrentCell != null && dataGridView_mt.CurrentCell.RowIndex >= 0)
             {
-                Sql_detil_osszerak(dataGridView_mt.CurrentCell.RowIndex);
+                Sql_detail_osszerak(dataGridView_mt.CurrentCell.RowIndex);
             };
         }
         #endregion

@@ -169,36 +169,36 @@ namespace alt
             ((TanColorTable)Renderer_.ColorTable).InitTanLunaColors(ref ((TanColorTable)Renderer_.ColorTable).tanRGB);
             ToolStript_beallit(Renderer_, ref Contr_, false);
         }
-        protected ToolStripProfessionalRenderer ToolStript_beallit(ToolStripProfessionalRenderer Rendered__, ref Dictionary<byte, szinek_r> Contr_, bool in_out)
+        protected ToolStripProfessionalRenderer ToolStript_beallit(ToolStripProfessionalRenderer Renderer_, ref Dictionary<byte, szinek_r> Contr_, bool in_out)
         {
 
             // Toolbar table (100). Separators use keys 49/50, the image margin uses 35-37, button
             // gradients use 28-33 and the border uses 34. The menu-related keys 16, 19-23, 27 and
             // 56 are shared with the other two tables.
-            if (((TanColorTable)Rendered__.ColorTable).color_Tabla_Azon == 100)
+            if (((TanColorTable)Renderer_.ColorTable).color_Tabla_Azon == 100)
             {
                 if (in_out)
                 {
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground] = Contr_[16].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark] = Contr_[49].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight] = Contr_[50].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected] = Contr_[19].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin] = Contr_[20].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle] = Contr_[56].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd] = Contr_[21].szin_s;               
-                   ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin] = Contr_[22].szin_s;
-                   ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd] = Contr_[23].szin_s;
-                   ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin] = Contr_[35].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle] = Contr_[36].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd] = Contr_[37].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder] = Contr_[27].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin] = Contr_[28].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle] = Contr_[29].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd] = Contr_[30].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin] = Contr_[31].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle] = Contr_[32].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd] = Contr_[33].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripBorder] = Contr_[34].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground] = Contr_[16].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark] = Contr_[49].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight] = Contr_[50].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected] = Contr_[19].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin] = Contr_[20].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle] = Contr_[56].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd] = Contr_[21].szin_s;               
+                   ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin] = Contr_[22].szin_s;
+                   ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd] = Contr_[23].szin_s;
+                   ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin] = Contr_[35].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle] = Contr_[36].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd] = Contr_[37].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder] = Contr_[27].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin] = Contr_[28].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle] = Contr_[29].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd] = Contr_[30].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin] = Contr_[31].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle] = Contr_[32].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd] = Contr_[33].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripBorder] = Contr_[34].szin_s;
 
                 }
                 else
@@ -206,139 +206,139 @@ namespace alt
                     // Reading back overwrites the palette entries for this table. After
                     // szin_Default_Rendered, these keys hold the renderer defaults in place of the
                     // values from szin_alap_ini.
-                    Contr_[16].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground];
-                    Contr_[49].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark];
-                    Contr_[50].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight];
-                    Contr_[19].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected];
-                    Contr_[20].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin];
-                    Contr_[56].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle];
-                    Contr_[21].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd];                   
-                    Contr_[22].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin];
-                    Contr_[23].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd];
-                    Contr_[35].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin];
-                    Contr_[36].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle];
-                    Contr_[37].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd];
-                    Contr_[27].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder];
-                    Contr_[28].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin];
-                    Contr_[29].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle];
-                    Contr_[30].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd];
-                    Contr_[31].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin];
-                    Contr_[32].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle];
-                    Contr_[33].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd];
-                    Contr_[34].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripBorder];
+                    Contr_[16].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground];
+                    Contr_[49].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark];
+                    Contr_[50].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight];
+                    Contr_[19].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected];
+                    Contr_[20].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin];
+                    Contr_[56].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle];
+                    Contr_[21].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd];                   
+                    Contr_[22].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin];
+                    Contr_[23].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd];
+                    Contr_[35].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin];
+                    Contr_[36].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle];
+                    Contr_[37].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd];
+                    Contr_[27].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder];
+                    Contr_[28].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin];
+                    Contr_[29].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle];
+                    Contr_[30].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd];
+                    Contr_[31].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin];
+                    Contr_[32].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle];
+                    Contr_[33].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd];
+                    Contr_[34].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripBorder];
                 }
 
             }
             // Status strip table (101). This has the same shape as the toolbar branch but reads
             // the Status_ keys: separators 51/52, margin 46-48, buttons 39-44, border 45.
-            if (((TanColorTable)Rendered__.ColorTable).color_Tabla_Azon == 101)
+            if (((TanColorTable)Renderer_.ColorTable).color_Tabla_Azon == 101)
             {
                 if (in_out)
                 {
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground] = Contr_[16].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark] = Contr_[51].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight] = Contr_[52].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected] = Contr_[19].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin] = Contr_[20].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle] = Contr_[56].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd] = Contr_[21].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground] = Contr_[16].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark] = Contr_[51].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight] = Contr_[52].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected] = Contr_[19].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin] = Contr_[20].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle] = Contr_[56].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd] = Contr_[21].szin_s;
                 
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin] = Contr_[22].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd] = Contr_[23].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin] = Contr_[46].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle] = Contr_[47].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd] = Contr_[48].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder] = Contr_[27].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin] = Contr_[39].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle] = Contr_[40].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd] = Contr_[41].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin] = Contr_[42].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle] = Contr_[43].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd] = Contr_[44].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripBorder] = Contr_[45].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin] = Contr_[22].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd] = Contr_[23].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin] = Contr_[46].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle] = Contr_[47].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd] = Contr_[48].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder] = Contr_[27].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin] = Contr_[39].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle] = Contr_[40].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd] = Contr_[41].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin] = Contr_[42].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle] = Contr_[43].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd] = Contr_[44].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripBorder] = Contr_[45].szin_s;
                 }
                 else
                 {
-                    Contr_[16].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground];
-                    Contr_[51].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark];
-                    Contr_[52].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight];
-                    Contr_[19].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected];
-                    Contr_[20].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin];
-                    Contr_[56].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle];
-                    Contr_[21].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd];
+                    Contr_[16].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground];
+                    Contr_[51].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark];
+                    Contr_[52].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight];
+                    Contr_[19].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected];
+                    Contr_[20].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin];
+                    Contr_[56].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle];
+                    Contr_[21].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd];
                    
-                    Contr_[22].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin];
-                    Contr_[23].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd];
-                    Contr_[46].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin];
-                    Contr_[47].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle];
-                    Contr_[48].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd];
-                    Contr_[27].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder];
-                    Contr_[39].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin];
-                    Contr_[40].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle];
-                    Contr_[41].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd];
-                    Contr_[42].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin];
-                    Contr_[43].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle];
-                    Contr_[44].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd];
-                    Contr_[45].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripBorder];
+                    Contr_[22].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin];
+                    Contr_[23].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd];
+                    Contr_[46].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin];
+                    Contr_[47].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle];
+                    Contr_[48].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd];
+                    Contr_[27].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder];
+                    Contr_[39].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin];
+                    Contr_[40].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle];
+                    Contr_[41].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd];
+                    Contr_[42].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin];
+                    Contr_[43].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle];
+                    Contr_[44].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd];
+                    Contr_[45].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripBorder];
                 }
 
             }
             // Menu table (0). Separators use 17/18, the margin uses 24-26, and the selected-button
             // gradient uses 53-55. ToolStripBorder is never written or read here, so key 34 and
             // tanRGB's border entry are left as they are.
-            if (((TanColorTable)Rendered__.ColorTable).color_Tabla_Azon == 0)
+            if (((TanColorTable)Renderer_.ColorTable).color_Tabla_Azon == 0)
             {
                 if (in_out)
                 {
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground] = Contr_[16].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark] = Contr_[17].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight] = Contr_[18].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected] = Contr_[19].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin] = Contr_[20].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle] = Contr_[56].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd] = Contr_[21].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground] = Contr_[16].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark] = Contr_[17].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight] = Contr_[18].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected] = Contr_[19].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin] = Contr_[20].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle] = Contr_[56].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd] = Contr_[21].szin_s;
                 
-                   ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin] = Contr_[22].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd] = Contr_[23].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin] = Contr_[24].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle] = Contr_[25].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd] = Contr_[26].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder] = Contr_[27].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin] = Contr_[53].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle] = Contr_[54].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd] = Contr_[55].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin] = Contr_[31].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle] = Contr_[32].szin_s;
-                    ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd] = Contr_[33].szin_s;
+                   ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin] = Contr_[22].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd] = Contr_[23].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin] = Contr_[24].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle] = Contr_[25].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd] = Contr_[26].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder] = Contr_[27].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin] = Contr_[53].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle] = Contr_[54].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd] = Contr_[55].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin] = Contr_[31].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle] = Contr_[32].szin_s;
+                    ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd] = Contr_[33].szin_s;
                 }
                 else
                 {
-                    Contr_[16].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground];
-                    Contr_[17].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark];
-                    Contr_[18].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight];
-                    Contr_[19].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected];
-                    Contr_[20].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin];
-                    Contr_[56].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle];
-                    Contr_[21].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd];
+                    Contr_[16].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ToolStripDropDownBackground];
+                    Contr_[17].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorDark];
+                    Contr_[18].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.SeparatorLight];
+                    Contr_[19].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemSelected];
+                    Contr_[20].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientBegin];
+                    Contr_[56].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientMiddle];
+                    Contr_[21].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuItemPressedGradientEnd];
                    
-                    Contr_[22].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin];
-                    Contr_[23].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd];
-                    Contr_[24].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin];
-                    Contr_[25].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle];
-                    Contr_[26].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd];
-                    Contr_[27].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder];
-                    Contr_[53].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin];
-                    Contr_[54].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle];
-                    Contr_[55].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd];
-                    Contr_[31].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin];
-                    Contr_[32].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle];
-                    Contr_[33].szin_s = ((TanColorTable)Rendered__.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd];
+                    Contr_[22].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientBegin];
+                    Contr_[23].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuStripGradientEnd];
+                    Contr_[24].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientBegin];
+                    Contr_[25].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientMiddle];
+                    Contr_[26].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ImageMarginGradientEnd];
+                    Contr_[27].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.MenuBorder];
+                    Contr_[53].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientBegin];
+                    Contr_[54].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientMiddle];
+                    Contr_[55].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonSelectedGradientEnd];
+                    Contr_[31].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientBegin];
+                    Contr_[32].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientMiddle];
+                    Contr_[33].szin_s = ((TanColorTable)Renderer_.ColorTable).tanRGB[TanColorTable.KnownColors.ButtonPressedGradientEnd];
                 }
 
             }
 
 
-            return Rendered__;
+            return Renderer_;
         }
         /// <summary>
         /// Applies palette entries ind_forecolor and ind_backcolor to one control. Passing 255 for

@@ -209,7 +209,7 @@ namespace alt
         /// Which children the new user gets depends on szin_adat_p; the kell_szin_mas_user mode
         /// adds only the attribute.
         /// </summary>
-        private void xmlFelahszn_ins(ref XmlDocument xmlDoc, ref XmlElement xmlBook, string felhaszn, string path)
+        private void xmlFelhaszn_ins(ref XmlDocument xmlDoc, ref XmlElement xmlBook, string felhaszn, string path)
         {
             // Create the attribute node and give it a value
             XmlAttribute xmlAttr = xmlDoc.CreateAttribute("Felhasz");
@@ -498,7 +498,7 @@ namespace alt
                     // Append the element at the end of XmlDocument
                     doc.AppendChild(xmlelem);//root létrehozása
                     xmlelem0 = doc.CreateElement("Felhaszn");// egy mező létrehozása a részletnek
-                    xmlFelahszn_ins(ref doc, ref xmlelem0, felhaszn, path);
+                    xmlFelhaszn_ins(ref doc, ref xmlelem0, felhaszn, path);
                     xmlelem.AppendChild(xmlelem0);
                 }
                 else
@@ -521,14 +521,14 @@ namespace alt
                         if (!olvas)//nem volt a userek között
                         {
                             xmlelem0 = doc.CreateElement("Felhaszn");// egy mező létrehozása a részletnek
-                            xmlFelahszn_ins(ref doc, ref xmlelem0, felhaszn, path);
+                            xmlFelhaszn_ins(ref doc, ref xmlelem0, felhaszn, path);
                             xmlelem.AppendChild(xmlelem0);
                         }
                     }
                     else
                     { // a Felhasznalok-on belül egy Felhaszn-nal felvesszük az elso felhasznalot +ot 
                         xmlelem0 = doc.CreateElement("Felhaszn");// egy mező létrehozása a részletnek
-                        xmlFelahszn_ins(ref doc, ref xmlelem0, felhaszn, path);
+                        xmlFelhaszn_ins(ref doc, ref xmlelem0, felhaszn, path);
                         // Append Felhasznalo element to end of root
                         xmlelem.AppendChild(xmlelem0);
                     }
