@@ -177,8 +177,6 @@ namespace alt
         {
             szam = 0;
             bool Result;
-            string s = "";
-            s=sender.GetType().ToString();
             Result = double.TryParse((sender as TextBox).Text, out szam);
             if (!Result)
             {
@@ -412,10 +410,8 @@ namespace alt
             int dind = 0;
             int szam_seg;
             string eredm = "";
-            dind = 0;
             szam_seg = szam;
             szam = Math.Abs(szam);
-            eredm = "";
             if (szam > 0)
                 eredm = CreateNumberString(szam, dind);
             // From 1000 up, a trailing "-" left by an EZER- with no lower part is cut off, so 2000
@@ -450,7 +446,6 @@ namespace alt
             string tempString = "", tempString2 = "",
              recurscallstr = "", returnstr = "";
             int mod_int, track;
-            double dblDev = 0;
             bool nullaVan = false, recursNullaVan = false;
 
             // Add the string for one ('1') whether it's egy or nolla
@@ -507,18 +502,18 @@ namespace alt
                                 nullaVan = true;
                             else
                                 nullaVan = false;
-                            returnstr = (string)(ones[mod_int]) + returnstr;
+                            returnstr = ones[mod_int] + returnstr;
                             break;
                         }
                     case 2:
                         {
                             if (nullaVan)
                             {
-                                returnstr = (string)(tens[mod_int]) + returnstr;
+                                returnstr = tens[mod_int] + returnstr;
                             }
                             else
                             {
-                                returnstr = (string)(twos[mod_int]) + returnstr;
+                                returnstr = twos[mod_int] + returnstr;
                             }
                             break;
                         }
@@ -526,7 +521,7 @@ namespace alt
                         {
                             if (mod_int > 0)
                             {
-                                returnstr = (string)(ones[mod_int]) + "SZÁZ" + returnstr;
+                                returnstr = ones[mod_int] + "SZÁZ" + returnstr;
                                 nullaVan = false;
                             }
                             else
@@ -541,7 +536,7 @@ namespace alt
                             {
                                 if (mod_int > 0)
                                 {
-                                    returnstr = (string)(ones[mod_int]) + "EZER-" + returnstr;
+                                    returnstr = ones[mod_int] + "EZER-" + returnstr;
                                     nullaVan = false;
                                 }
                                 else
@@ -572,7 +567,7 @@ namespace alt
                             {
                                 if (mod_int > 0)
                                 {
-                                    returnstr = (string)(tens[mod_int]) + "EZER-" + returnstr;
+                                    returnstr = tens[mod_int] + "EZER-" + returnstr;
                                     nullaVan = false;
                                 }
                                 else
@@ -584,7 +579,7 @@ namespace alt
                             {
                                 if (mod_int > 0)
                                 {
-                                    returnstr = (string)(twos[mod_int]) + returnstr;
+                                    returnstr = twos[mod_int] + returnstr;
                                     nullaVan = false;
                                 }
                                 else
@@ -612,7 +607,7 @@ namespace alt
                             {
                                 if (mod_int > 0)
                                 {
-                                    returnstr = (string)(ones[mod_int]) + "SZÁZ" + returnstr;
+                                    returnstr = ones[mod_int] + "SZÁZ" + returnstr;
                                 }
                             }
                             break;
@@ -645,12 +640,10 @@ namespace alt
                         }
                 }
 
-                // The integer division already drops the last digit; Round does nothing to the
-                // whole number.
-                dblDev = (double)(n / 10);
-                n = (int)(Math.Round(dblDev, 0));
+                // The integer division drops the digit just handled.
+                n /= 10;
             }
-            return returnstr.ToUpper(); ;
+            return returnstr.ToUpper();
         }
     }
 }

@@ -187,8 +187,7 @@ namespace alt
                         // Cells are looked up by column name, so the relation field must be one of
                         // the main table's Fejlec columns. Those columns are named after
                         // adatbazisnev in Fejlec_megnev_dt.
-                        var nm_rele = (dataGridView_mt.Rows[id]).Cells[sql_par_detail1.Dt_sql_script_m_relation1].Value;
-                        rele_dt1 = nm_rele;
+                        rele_dt1 = dataGridView_mt.Rows[id].Cells[sql_par_detail1.Dt_sql_script_m_relation1].Value;
                         // The query is the detail select, then the where part, then the relation
                         // column, then "=?". For example, "SELECT * FROM t" + " WHERE " + "kod"
                         // gives "SELECT * FROM t WHERE kod=?".
@@ -196,16 +195,14 @@ namespace alt
                     };
                     if (sql_par_detail3.Arany > 0)
                     {
-                        var nm_rele = dataGridView_mt.Rows[id].Cells[sql_par_detail3.Dt_sql_script_m_relation1].Value;
-                        rele_dt3 = nm_rele;
+                        rele_dt3 = dataGridView_mt.Rows[id].Cells[sql_par_detail3.Dt_sql_script_m_relation1].Value;
                         ssql_dt3 = sql_par_detail3.Dt_sql_script_datail1 + sql_par_detail3.Dt_sql_script_w_datail1 + sql_par_detail3.Dt_sql_script_d_relation1 + "=?";
                     };
                     // A detail table with an Arany of 0 keeps an empty query string, and Frissit_d
                     // leaves its grid untouched.
                     if (sql_par_detail2.Arany > 0)
                     {
-                        var nm_rele = dataGridView_mt.Rows[id].Cells[sql_par_detail2.Dt_sql_script_m_relation1].Value;
-                        rele_dt2 = nm_rele;
+                        rele_dt2 = dataGridView_mt.Rows[id].Cells[sql_par_detail2.Dt_sql_script_m_relation1].Value;
                         ssql_dt2 = sql_par_detail2.Dt_sql_script_datail1 + sql_par_detail2.Dt_sql_script_w_datail1 + sql_par_detail2.Dt_sql_script_d_relation1 + "=?";
                     };
                     // The highlight box shows the named field of the selected row. The field must

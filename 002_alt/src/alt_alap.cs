@@ -31,13 +31,13 @@ namespace alt
 
         public void hiba_ir(string s)
         {
-            System.Windows.Forms.DialogResult d = System.Windows.Forms.MessageBox.Show(s, caption_p, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error);
+            System.Windows.Forms.MessageBox.Show(s, caption_p, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error);
 
         }
 
         public void hiba_ir(string s, System.Windows.Forms.MessageBoxIcon icon_)
         {
-            System.Windows.Forms.DialogResult d = System.Windows.Forms.MessageBox.Show(s, caption_p, System.Windows.Forms.MessageBoxButtons.OK, icon_);
+            System.Windows.Forms.MessageBox.Show(s, caption_p, System.Windows.Forms.MessageBoxButtons.OK, icon_);
 
         }
 
@@ -48,8 +48,7 @@ namespace alt
                 System.Windows.Forms.MessageBoxOptions.RightAlign);
 
             // Any result other than Yes counts as no.
-            if (d == System.Windows.Forms.DialogResult.Yes) return true;
-            else return false;
+            return d == System.Windows.Forms.DialogResult.Yes;
 
         }
         public bool IsValidHexString(IEnumerable<char> hexString)
@@ -186,12 +185,9 @@ namespace alt
             // "12345678" gives red 0x12, green 0x34 and blue 0x56.
             if (String.IsNullOrWhiteSpace(szin) == false && szin.Length >= 6 && IsValidHexString(szin)==true)
             {
-                string debugstring=szin.Substring(0, 2);
-                int rint = int.Parse(debugstring, System.Globalization.NumberStyles.HexNumber);
-                debugstring =szin.Substring(2, 2);
-                int gint = int.Parse(debugstring, System.Globalization.NumberStyles.HexNumber);
-                debugstring = szin.Substring(4, 2);
-                int bint = int.Parse(debugstring, System.Globalization.NumberStyles.HexNumber);
+                int rint = int.Parse(szin.Substring(0, 2), System.Globalization.NumberStyles.HexNumber);
+                int gint = int.Parse(szin.Substring(2, 2), System.Globalization.NumberStyles.HexNumber);
+                int bint = int.Parse(szin.Substring(4, 2), System.Globalization.NumberStyles.HexNumber);
 
                 // The result is always fully opaque.
                 return System.Drawing.Color.FromArgb(255, rint, gint, bint);
@@ -204,11 +200,8 @@ namespace alt
         }
         protected string hexto_string(Color cl)
         {
-            string r = "";
             // Red gives "FFFF0000", and dropping the first two digits leaves "FF0000".
-            r = cl.ToArgb().ToString("X8");
-            r = r.Substring(2);
-            return r;
+            return cl.ToArgb().ToString("X8").Substring(2);
         }
 
     }

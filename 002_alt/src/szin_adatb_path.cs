@@ -506,7 +506,7 @@ namespace alt
                                 ToolScr.Add(((StatusStrip)c).Name, new ToolStripProfessionalRenderer(new TanColorTable()));
 
                             }
-                            Renderer_StatusStrip = Renderer_StatusStrip = ToolScr[((StatusStrip)c).Name];
+                            Renderer_StatusStrip = ToolScr[((StatusStrip)c).Name];
                             ((TanColorTable)Renderer_StatusStrip.ColorTable).color_Tabla_Azon = 101;
                             ((TanColorTable)Renderer_StatusStrip.ColorTable).useColorTable = szin_user_erdeti;
                             ((StatusStrip)c).Renderer = Renderer_StatusStrip;
@@ -543,7 +543,7 @@ namespace alt
                             {
 
 
-                                TabPage tb = ((TabPage)((TabControl)c).TabPages[i]);
+                                TabPage tb = ((TabControl)c).TabPages[i];
                                 tb.BackColor = Contr[79].szin_s;
                                 tb.ForeColor = Contr[78].szin_s;
 
@@ -568,7 +568,7 @@ namespace alt
                         {
 
 
-                            TabPage tb = ((TabPage)((TabControl)c).TabPages[i]);
+                            TabPage tb = ((TabControl)c).TabPages[i];
                             tb.BackColor = Contr[79].szin_s;
                             tb.ForeColor = Contr[78].szin_s;
 
