@@ -190,7 +190,7 @@ Public Module basUtils
         Dim nFileSizeLow As Int32
         Dim dwReserved0 As Int32
         Dim dwReserved1 As Int32
-        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=260)> _
+        <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=MAX_PATH)> _
         <VBFixedString(MAX_PATH)> Dim cFileName() As Char
         <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=14)> _
         <VBFixedString(14)> Dim cAlternate() As Char
@@ -229,18 +229,10 @@ Public Module basUtils
 
     Public msg_box_tittle As Object = "Program"
     Public Function IsOS_Ver32_64() As Boolean
-        Dim retstr As String
-        ' IsNullOrEmpty gives a Boolean that is turned into the text "True" or "False" and matched
-        ' as text. Windows sets PROCESSOR_ARCHITEW6432 only for a 32-bit process running under
-        ' WOW64, so the function returns True only when this 32-bit process runs on 64-bit
-        ' Windows. A 64-bit process, or any process on 32-bit Windows, gets False.
-        retstr = String.IsNullOrEmpty(Environment.GetEnvironmentVariable("PROCESSOR_ARCHITEW6432"))
-        Select Case retstr
-            Case "True"
-                Return False
-            Case "False"
-                Return True
-        End Select
+        ' Windows sets PROCESSOR_ARCHITEW6432 only for a 32-bit process running under WOW64, so
+        ' the function returns True only when this 32-bit process runs on 64-bit Windows. A 64-bit
+        ' process, or any process on 32-bit Windows, gets False.
+        Return Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("PROCESSOR_ARCHITEW6432"))
     End Function
     Public Function Try_con_string_int(ByRef num As Int32, ByVal n_str As String) As Boolean
         ' num is reset first, so a failed conversion leaves 0. CInt rounds half to even, so "2.5"
@@ -298,9 +290,7 @@ Public Module basUtils
 
     Public Function ErrorMsg(ByVal ErrNum As Int32, ByVal ErrDesc As String, ByVal strFunction As String, ByVal strModule As String, Optional ByVal strSource As String = "") As Object
         Dim strMessage As String
-        Dim erDesc As String
         Dim erSource As String
-        erDesc = ErrDesc
         ' And binds tighter than Or, so Err.Source is used when strSource is Nothing or "".
         ' Otherwise the passed source is used.
         If IsNothing(strSource) Or (Not IsNothing(strSource)) And strSource = "" Then
@@ -308,13 +298,9 @@ Public Module basUtils
         Else
             erSource = strSource
         End If
-        ErrDesc = erDesc
-        If ErrDesc = "" Then
-            ErrDesc = erDesc
-        End If
         ' The labels are user-facing Hungarian text. The message lists the number, module,
         ' routine, original description and source.
-        strMessage = "Hiba száma: " & ErrNum & "." & vbCrLf & "Modul neve: " & strModule & vbCrLf & "Eljárás/funkció neve: " & strFunction & vbCrLf & vbCrLf & "Eredeti hibaüzenet: " & erDesc & vbCrLf & vbCrLf & erSource
+        strMessage = "Hiba száma: " & ErrNum & "." & vbCrLf & "Modul neve: " & strModule & vbCrLf & "Eljárás/funkció neve: " & strFunction & vbCrLf & vbCrLf & "Eredeti hibaüzenet: " & ErrDesc & vbCrLf & vbCrLf & erSource
         If Not g_logger Is Nothing Then
             Dim lErrLogType As System.Diagnostics.TraceEventType
             Dim sMessage As String
@@ -347,7 +333,7 @@ Public Module basUtils
             ' Negative error numbers get an "Internal" marker in the logged text.
             If iErrNum < 0 Then
                 sDisplayMessage = sDisplayMessage & vbCrLf & Chr(9) & "Internal"
-                iErrNum = iErrNum - &H80040000 - KEY_WOW64_32KEY
+                iErrNum = iErrNum - vbObjectError - 512
                 sEventLogMessage = sEventLogMessage & vbCrLf & Chr(9) & "Internal"
             End If
         End If
