@@ -6,7 +6,7 @@ using System.Windows.Forms;
 using actual_nyugta;
 using Xunit;
 
-/// <summary>N4-N7, N9, N10: what the register stand-in's actions set going in the program.</summary>
+/// <summary>What the register stand-in's actions set going in the program.</summary>
 public class RegisterTests
 {
     /// <summary>The register's barcode event, as the register calls it.</summary>

@@ -6,7 +6,7 @@ using Microsoft.Win32;
 using vb_alt;
 using Xunit;
 
-/// <summary>N1-N3, N8: switches, the database and register connections, the debug log.</summary>
+/// <summary>Switches, the database and register connections, the debug log.</summary>
 public class StartTests
 {
     /// <summary>Runs Program.Main as the program starts and reads Main_f's message once it is open.</summary>

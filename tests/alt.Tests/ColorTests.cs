@@ -8,7 +8,7 @@ using alt;
 using Xunit;
 using KnownColors = alt.TanColorTable.KnownColors;
 
-/// <summary>A1-A3: colouring a form, the settings file, the default strip colours.</summary>
+/// <summary>Colouring a form, the settings file, the default strip colours.</summary>
 public class ColorTests
 {
     static ColorSettings Settings(string icon = "", string file = null) =>

@@ -7,7 +7,7 @@ using System.Windows.Forms;
 using alt;
 using Xunit;
 
-/// <summary>A4-A10, A12, A13: checks, grid helpers, words, bytes, passwords, forms, painting, messages.</summary>
+/// <summary>Checks, grid helpers, words, bytes, passwords, forms, painting, messages.</summary>
 public class HelperTests
 {
     readonly ColorSettings cs = new ColorSettings();

@@ -1,4 +1,4 @@
-' V1: cDataAcces against the SQL Server stand-in (started by run.sh test with the seed).
+' cDataAcces against the SQL Server stand-in (started by run.sh test with the seed).
 Imports System.Data
 
 Public Class DataAccessTests
@@ -67,7 +67,7 @@ Public Class DataAccessTests
     <Fact>
     Public Sub Execute_and_ExecSPOutput_write_rows()
         Dim da = Connected()
-        Dim kod As String = "V1-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim kod As String = "T-" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Assert.True(da.Execute("insert into kerPenztargepFej (NyugtaSorszam, PenztargepKod, IsStorno) values ('00000/00001', @kod, 0)", False,
                                cDataAcces.QueryOptions.QO_UseText, New ArrayList From {New Object() {"@kod", DbType.AnsiString, 20, kod}}))
         Dim dt As New DataTable

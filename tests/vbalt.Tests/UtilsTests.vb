@@ -1,4 +1,4 @@
-' V2-V10: basUtils and cLogger; the Windows DLL calls run on the stand-in in stubs/win32.
+' basUtils and cLogger; the Windows DLL calls run on the stand-in in stubs/win32.
 Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 Imports Microsoft.Win32
