@@ -125,7 +125,7 @@ namespace alt
         {
             XmlDocument doc = new XmlDocument();
             string path = System.IO.Path.Combine(config_file_dir, config_file_nev_p);
-            string stocks_xpath = "";
+            string felhaszn_nev = "";
             node_felhaszn_p.Clear();
             // Names are stored upper-case, so the current name is upper-cased before the
             // comparison.
@@ -134,15 +134,14 @@ namespace alt
             {
                 doc.Load(path);
                 XmlElement root = doc.DocumentElement;
-                stocks_xpath = "Felhaszn";
-                XmlNodeList stockNodes = root.SelectNodes(stocks_xpath);
-                if (stockNodes.Count > 0)
+                XmlNodeList felhaszn_nodes = root.SelectNodes("Felhaszn");
+                if (felhaszn_nodes.Count > 0)
                 {
-                    foreach (XmlNode technode in stockNodes)
+                    foreach (XmlNode fnode in felhaszn_nodes)
                     {
                         // A Felhaszn element without a Felhasz attribute throws here.
-                        stocks_xpath = technode.Attributes["Felhasz"].Value;
-                        if (stocks_xpath != felhaszn_p) node_felhaszn_p.Add(stocks_xpath); 
+                        felhaszn_nev = fnode.Attributes["Felhasz"].Value;
+                        if (felhaszn_nev != felhaszn_p) node_felhaszn_p.Add(felhaszn_nev); 
                     }
                 }
                 node_felhaszn_p.Sort();
@@ -359,7 +358,7 @@ namespace alt
         {
             XmlDocument doc = new XmlDocument();
             string path_str = System.IO.Path.Combine(config_file_dir, config_file_nev_p);
-            string stocks_xpath = "";
+            string felhaszn_nev = "";
             string node_f = "";
             bool olvas = false;
             felhaszn = felhaszn.ToUpper();
@@ -369,15 +368,14 @@ namespace alt
                 {
                     doc.Load(path_str);
                     XmlElement root = doc.DocumentElement;
-                    stocks_xpath = "Felhaszn";
-                    XmlNodeList stockNodes = root.SelectNodes(stocks_xpath);
-                    if (stockNodes.Count > 0)
+                    XmlNodeList felhaszn_nodes = root.SelectNodes("Felhaszn");
+                    if (felhaszn_nodes.Count > 0)
                     {
                         XmlNodeList technode;
-                        foreach (XmlNode fnode in stockNodes)
+                        foreach (XmlNode fnode in felhaszn_nodes)
                         {
-                            stocks_xpath = fnode.Attributes["Felhasz"].Value;
-                            if (stocks_xpath == felhaszn)   //van ilyen user
+                            felhaszn_nev = fnode.Attributes["Felhasz"].Value;
+                            if (felhaszn_nev == felhaszn)   //van ilyen user
                             {
                                 olvas = true;
                                 technode = fnode.ChildNodes;
@@ -486,7 +484,7 @@ namespace alt
         {
             XmlDocument doc = new XmlDocument();
             string path_file = System.IO.Path.Combine(config_file_dir, config_file_nev_p);
-            string suffix_file = "";
+            string felhaszn_nev = "";
             bool olvas = false;
             felhaszn = felhaszn.ToUpper();
             try
@@ -505,14 +503,13 @@ namespace alt
                 {//a torzs letezik
                     doc.Load(path_file);
                     xmlelem = doc.DocumentElement;//root file nyitvantartás path
-                    suffix_file = "Felhaszn";
-                    XmlNodeList stockNodes = xmlelem.SelectNodes(suffix_file);
-                    if (stockNodes.Count > 0)//vannak userek+olvasás
+                    XmlNodeList felhaszn_nodes = xmlelem.SelectNodes("Felhaszn");
+                    if (felhaszn_nodes.Count > 0)//vannak userek+olvasás
                     {
-                        foreach (XmlNode technode in stockNodes)
+                        foreach (XmlNode fnode in felhaszn_nodes)
                         {
-                            suffix_file = technode.Attributes["Felhasz"].Value;
-                            if (suffix_file == felhaszn)
+                            felhaszn_nev = fnode.Attributes["Felhasz"].Value;
+                            if (felhaszn_nev == felhaszn)
                             {//már van egy ilyen user
                                 olvas = true;
                                 break;
